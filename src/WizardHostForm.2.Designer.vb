@@ -1,0 +1,56 @@
+Partial Class WizardHostForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents WizardControlMain As DevExpress.XtraWizard.WizardControl
+    Friend WithEvents WizardPageWelcome As DevExpress.XtraWizard.WelcomeWizardPage
+    Friend WithEvents WizardPageStep1 As DevExpress.XtraWizard.WizardPage
+    Friend WithEvents WizardPageCompletion As DevExpress.XtraWizard.CompletionWizardPage
+    Friend WithEvents WizardPageStep2 As DevExpress.XtraWizard.WizardPage
+    Friend WithEvents GroupBoxStep1Choices As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonStep1ImagesAndData As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonStep1DataOnly As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonStep1ImagesOnly As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBoxImagesAndDataChoices As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonImagesAndDataAnalyze As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBoxDataOnlyChoices As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonDataOnlyAnalyze As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonDataOnlyPermanentlyDelete As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonDataOnlyUpdateIndexingOnExisting As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBoxImagesOnlyChoices As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonImagesOnlyAttachToExistingDocuments As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonImagesOnlyCreateNew As System.Windows.Forms.RadioButton
+    Friend WithEvents WizardPageSharedSettings1 As DevExpress.XtraWizard.WizardPage
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents ComboBoxDepartmentSelection As System.Windows.Forms.ComboBox
+    Friend WithEvents FolderBrowserDialogMain As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents ButtonSelectImageFolder As System.Windows.Forms.Button
+    Friend WithEvents TextBoxImageDirectory As System.Windows.Forms.TextBox
+    Friend WithEvents LabelImagesPath As System.Windows.Forms.Label
+    Friend WithEvents LabelDataFile As System.Windows.Forms.Label
+    Friend WithEvents ButtonSelectDataFile As System.Windows.Forms.Button
+    Friend WithEvents TextBoxDataFile As System.Windows.Forms.TextBox
+    Friend WithEvents GroupBoxDatabaseSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents LabelReviewConnectionInformation As System.Windows.Forms.Label
+    Friend WithEvents ButtonCompletionProcess As System.Windows.Forms.Button
+    Friend WithEvents ButtonCompletionValidate As System.Windows.Forms.Button
+    Friend WithEvents ProgressBarControlFinish As DevExpress.XtraEditors.ProgressBarControl
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents ComboBoxSavedSharedSettings As System.Windows.Forms.ComboBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents ButtonSaveSharedSettingsPage1 As System.Windows.Forms.Button
+    Friend WithEvents GroupBoxSharedSettingsSource As System.Windows.Forms.GroupBox
+    Friend WithEvents OpenFileDialogMain As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents GroupBoxImageOptions As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBoxGeneralOptions As System.Windows.Forms.GroupBox
+    Friend WithEvents ComboBoxInstrument As System.Windows.Forms.ComboBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents DateEditDefaultRecordDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents TextBoxNotes As System.Windows.Forms.TextBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents WizardPageDataFileSettings As DevExpress.XtraWizard.WizardPage
+    Friend WithEvents LabelConnection_DataFileSettings As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents ComboBoxSavedFieldMappings As System.Windows.Forms.ComboBox
+    Friend WithEvents ButtonSaveFieldMappings As System.Windows.Forms.Button
+End Class

@@ -1,0 +1,64 @@
+Partial Class WizardHostForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ButtonResetFieldMappings As System.Windows.Forms.Button
+    Friend WithEvents RadioButtonImagesAndDataCreateNew As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonDataOnlyCreateNew As System.Windows.Forms.RadioButton
+    Friend WithEvents LabelControlReviewSummary As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents LabelConnection_SharedSettingsPage1 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents ButtonSelectLogFolder As System.Windows.Forms.Button
+    Friend WithEvents TextBoxOutputFileFolder As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents LabelDatabaseValidation As System.Windows.Forms.Label
+    Friend WithEvents LabelStatus As System.Windows.Forms.Label
+    Friend WithEvents CheckBoxFileHasHeaders As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBoxDelimiters As System.Windows.Forms.GroupBox
+    Friend WithEvents TextBoxOtherDelimiter As System.Windows.Forms.TextBox
+    Friend WithEvents RadioButtonOtherDelimiter As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonPipeDelimiter As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonTabDelimiter As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonCommaDelimiter As System.Windows.Forms.RadioButton
+    Friend WithEvents GridControlFileFields As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridViewFileFields As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents GridColumnFileFieldName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridColumnMappedField As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridColumnFieldName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents GridControlMelriBexFields As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridViewMelriBexFields As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents GridColumnMelriBexFieldName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridColumnMelriBexDataType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridColumnMelriBexMaxLength As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridColumnCommands As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents RepositoryItemButtonEditDisabledControls As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents RepositoryItemButtonEditControls As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents DatabaseSettingsControlMain As DataIntegrationWizard.Controls.DatabaseSettingsControl
+    Friend WithEvents ButtonMapFields As System.Windows.Forms.Button
+    Friend WithEvents ComboBoxFilenameFormat As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelFileNameFormat As System.Windows.Forms.Label
+    Friend WithEvents RadioButtonImagesOnlyDeleteExistingAndAddNew As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonImagesAndDataUpdateIndexingOnExistingAndAttach As System.Windows.Forms.RadioButton
+
+    Friend WithEvents ButtonUnmapField As System.Windows.Forms.Button
+    Friend WithEvents ToolTipMap As System.Windows.Forms.ToolTip
+    Friend WithEvents ToolTipUnmap As System.Windows.Forms.ToolTip
+    Friend WithEvents GroupBoxLegalIndexing As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonLegalIndexingCityAndSubdivision As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonLegalIndexingSubdivisionOnly As System.Windows.Forms.RadioButton
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents TimeEditDefaultRecordTime As DevExpress.XtraEditors.TimeEdit
+    Friend WithEvents GroupBoxDocumentDate As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonDocumentDateUseToday As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonDocumentDateBlank As System.Windows.Forms.RadioButton
+    Friend WithEvents WizardPageSharedSettings2 As DevExpress.XtraWizard.WizardPage
+    Friend WithEvents ButtonSaveSharedSettingsPage2 As System.Windows.Forms.Button
+    Friend WithEvents GroupBoxDefaultOptions As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBoxInvalidCityMapping As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButtonSkipInvalidCity As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonAddInvalidCity As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBoxInvalidSubdivisionMapping As System.Windows.Forms.GroupBox
+End Class
