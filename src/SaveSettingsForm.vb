@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports BrateNo.Common.Core.Extensions
+Imports DocuPro.Common.Core.Extensions
 
 Public Class SaveSettingsForm
 

@@ -1,9 +1,9 @@
 Imports System.IO
-Imports BrateNo.Common.Arguments
-Imports BrateNo.Common.Criteria
-Imports BrateNo.Common.Entities
-Imports BrateNo.Services
-Imports BrateNoUtilities
+Imports DocuPro.Common.Arguments
+Imports DocuPro.Common.Criteria
+Imports DocuPro.Common.Entities
+Imports DocuPro.Services
+Imports DocuProUtilities
 Imports DataIntegrationWizard.Args
 Imports DataIntegrationWizard.POCO
 

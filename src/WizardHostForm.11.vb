@@ -5,9 +5,9 @@ Imports DataIntegrationWizard.Enums
 Imports DataIntegrationWizard.POCO
 Imports System.Data.SqlClient
 Imports System.Diagnostics.CodeAnalysis
-Imports BrateNo.Data
-Imports PagePresentationHelpers = BrateNo.PagePresentations.Implementations.PagePresentationHelpers
-Imports DataFile = BrateNo.Data.DataFile
+Imports DocuPro.Data
+Imports PagePresentationHelpers = DocuPro.PagePresentations.Implementations.PagePresentationHelpers
+Imports DataFile = DocuPro.Data.DataFile
 Imports System.Data.Entity.Core
 
 Partial Public Class WizardHostForm

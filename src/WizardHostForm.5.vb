@@ -641,10 +641,10 @@ Partial Public Class WizardHostForm
 
         Dim isLastFile As Boolean
 
-        Dim utilitiesService As New BrateNo.Services.UtilitiesService(DatabaseSettingsControlMain.SelectedDatabase.ConnectionString)
+        Dim utilitiesService As New DocuPro.Services.UtilitiesService(DatabaseSettingsControlMain.SelectedDatabase.ConnectionString)
         ' Trailing backslashes are trimmed, so "C:\Res\" is passed on as "C:\Res". The option is
         ' read again for every folder, because this runs on each recursive call.
-        Dim resource_path = utilitiesService.GetOption(New BrateNo.Common.Criteria.OptionCriteria("resource_path")).TrimEnd("\"c)
+        Dim resource_path = utilitiesService.GetOption(New DocuPro.Common.Criteria.OptionCriteria("resource_path")).TrimEnd("\"c)
 
         For Each file In filesList.OrderBy(Function(f) f.Name).ToList()
 

@@ -8,11 +8,11 @@ Imports DataIntegrationWizard.POCO.ApplicationData
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
-Imports BrateNo.Common.Core
-Imports BrateNo.Common.POCO
-Imports BrateNo.Common.POCO.Lookups
-Imports BrateNo.Services
-Imports BrateNoSecUtil.BLL
+Imports DocuPro.Common.Core
+Imports DocuPro.Common.POCO
+Imports DocuPro.Common.POCO.Lookups
+Imports DocuPro.Services
+Imports DocuProSecUtil
 Imports System.IO
 
 Partial Public Class WizardHostForm
@@ -147,7 +147,7 @@ Partial Public Class WizardHostForm
         If DatabaseSettingsControlMain.SelectedDatabase IsNot Nothing Then
             Dim svc As New DepartmentService(DatabaseSettingsControlMain.SelectedDatabase.ConnectionString)
             ' The criteria ask the service for an extra first item whose text is empty.
-            Dim criteria As New BrateNo.Common.Criteria.DepartmentCriteria() With {
+            Dim criteria As New DocuPro.Common.Criteria.DepartmentCriteria() With {
                 .IncludeAdditionalItemFirst = True,
                 .AdditionalFirstItemText = String.Empty
             }

@@ -3,8 +3,8 @@ Imports DataIntegrationWizard.Enums
 Imports DataIntegrationWizard.POCO
 Imports DevExpress.Office.Utils
 Imports DevExpress.Utils.Behaviors
-Imports BrateNo.Common.Core
-Imports BrateNo.Common.Core.Extensions
+Imports DocuPro.Common.Core
+Imports DocuPro.Common.Core.Extensions
 Imports System.IO
 
 Partial Public Class WizardHostForm
@@ -70,8 +70,8 @@ Partial Public Class WizardHostForm
 
         ' Both NullDate and OldestCommonlyUsedDate show as Blank. Saving from the Blank radio
         ' always stores NullDate.
-        If PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = BrateNo.Common.DocumentDateDefaultOptions.NullDate OrElse
-           PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = BrateNo.Common.DocumentDateDefaultOptions.OldestCommonlyUsedDate Then
+        If PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = DocuPro.Common.DocumentDateDefaultOptions.NullDate OrElse
+           PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = DocuPro.Common.DocumentDateDefaultOptions.OldestCommonlyUsedDate Then
             RadioButtonDocumentDateBlank.Checked = True
         Else
             RadioButtonDocumentDateUseToday.Checked = True
@@ -324,9 +324,9 @@ Partial Public Class WizardHostForm
         End If
 
         If RadioButtonDocumentDateBlank.Checked Then
-            PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = BrateNo.Common.DocumentDateDefaultOptions.NullDate
+            PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = DocuPro.Common.DocumentDateDefaultOptions.NullDate
         Else
-            PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = BrateNo.Common.DocumentDateDefaultOptions.CurrentDate
+            PersistedData.SharedSettingsPage1.DefaultDocumentDateOption = DocuPro.Common.DocumentDateDefaultOptions.CurrentDate
         End If
 
         PersistedData.SharedSettingsPage1.DatabaseConnectionName = DatabaseSettingsControlMain.ComboBoxDatabaseSelection.Text

@@ -9,8 +9,8 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraGrid.Views.Grid.ViewInfo
 Imports DevExpress.XtraWizard
-Imports BrateNo
-Imports BrateNo.Common
+Imports DocuPro
+Imports DocuPro.Common
 
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports DevExpress.XtraRichEdit
 Imports DevExpress.XtraRichEdit.API.Native
-Imports BrateNo.Common.Core.EnumHelpers
+Imports DocuPro.Common.Core.EnumHelpers
 Imports DataIntegrationWizard.Enums
 Imports DataIntegrationWizard.Models.Import
 Imports DataIntegrationWizard.POCO

@@ -1,5 +1,5 @@
 Imports DataIntegrationWizard.Entities
-Imports BrateNo.Common.Entities
+Imports DocuPro.Common.Entities
 
 Namespace POCO
     ''' <summary>

@@ -1,4 +1,4 @@
-Imports BrateNo.Common.Entities
+Imports DocuPro.Common.Entities
 
 Namespace POCO
     ''' <summary>

@@ -1,4 +1,4 @@
-Imports BrateNo.Common.Entities
+Imports DocuPro.Common.Entities
 Imports MoreLinq
 
 Namespace POCO
@@ -24,9 +24,9 @@ Namespace POCO
 			End Get
 		End Property
 
-		Public ReadOnly Property SubdivisionsToSkip As List(Of BrateNo.Common.Entities.SubdivisionEntity)
+		Public ReadOnly Property SubdivisionsToSkip As List(Of DocuPro.Common.Entities.SubdivisionEntity)
 			Get
-				Dim result As New List(Of BrateNo.Common.Entities.SubdivisionEntity)
+				Dim result As New List(Of DocuPro.Common.Entities.SubdivisionEntity)
 
 				For Each document In Documents.Where(Function(doc) doc.ShouldCreate AndAlso doc.Legals IsNot Nothing AndAlso doc.Legals.Any).ToList
 					result.AddRange(document.Legals.Where(Function(l) l.ShouldCreate AndAlso l.Subdivision IsNot Nothing).Select(Function(l) l.Subdivision).Where(Function(s) s.ShouldSkip).Select(Function(r) r.SubdivisionEntity))
@@ -38,7 +38,7 @@ Namespace POCO
 			End Get
 		End Property
 
-		Public ReadOnly Property InstrumentsToAdd As List(Of BrateNo.Common.Entities.InstrumentEntity)
+		Public ReadOnly Property InstrumentsToAdd As List(Of DocuPro.Common.Entities.InstrumentEntity)
 			Get
 				' De-duplicated by instrument name, keeping the first document's entity.
 				Return Documents.Where(Function(doc) doc.ShouldCreate).Select(Function(doc) doc.Instrument).Where(Function(i) i.ShouldCreate).Select(Function(i) i.InstrumentEntity).DistinctBy(Function(rd) rd.Name).ToList

@@ -1,13 +1,13 @@
 Imports DataIntegrationWizard.Core
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.POCO
 Imports NameParser
 Imports System.Text
 Imports System.Text.RegularExpressions
-Imports BrateNo.Common.Arguments
+Imports DocuPro.Common.Arguments
 Imports DataIntegrationWizard.Main
 Imports System.IO
-Imports BrateNo.Common.Entities
-Imports BrateNo.Common.Enums
+Imports DocuPro.Common.Entities
+Imports DocuPro.Common.Enums
 Namespace POCO
 Partial Public Class DataIntegrationProcessDataResults
   Implements IDisposable

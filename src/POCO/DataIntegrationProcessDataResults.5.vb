@@ -4,9 +4,9 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports DataIntegrationWizard.Core
 Imports DataIntegrationWizard.Enums
-Imports BrateNo.Common.Arguments
-Imports BrateNo.Common.Enums
-Imports BrateNo.Resources
+Imports DocuPro.Common.Arguments
+Imports DocuPro.Common.Enums
+Imports DocuPro.Resources
 Imports DataIntegrationWizard.Tables
 
 Namespace POCO

@@ -1,8 +1,8 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports DataIntegrationWizard.Enums
-Imports BrateNo.Common.Core
-Imports BrateNo.Common.Enums
+Imports DocuPro.Common.Core
+Imports DocuPro.Common.Enums
 
 Namespace POCO
     Partial Public Class DataIntegrationProcessDataResults
@@ -13,7 +13,7 @@ Namespace POCO
         ''' anything when results or UserSettings is Nothing. Each section below appears only when
         ''' the matching mapping or setting is active.
         ''' </summary>
-        Private Sub _WriteProcessDataSummaryResults(args As BrateNo.Common.Arguments.DataIntegrationWizardDataArgs, results As DataIntegrationProcessDataResults)
+        Private Sub _WriteProcessDataSummaryResults(args As DocuPro.Common.Arguments.DataIntegrationWizardDataArgs, results As DataIntegrationProcessDataResults)
             If results Is Nothing OrElse Me.UserSettings Is Nothing Then
                 Return
             End If
@@ -128,8 +128,8 @@ Namespace POCO
         ''' or subdivision-added events.
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            BrateNoCommonModule.BrateNoEventAggregator.GetEvent(Of Events.CityAdded).Unsubscribe(AddressOf handle_city_added)
-            BrateNoCommonModule.BrateNoEventAggregator.GetEvent(Of Events.SubdivisionAdded).Unsubscribe(AddressOf handle_subdivision_added)
+            DocuProCommonModule.DocuProEventAggregator.GetEvent(Of Events.CityAdded).Unsubscribe(AddressOf handle_city_added)
+            DocuProCommonModule.DocuProEventAggregator.GetEvent(Of Events.SubdivisionAdded).Unsubscribe(AddressOf handle_subdivision_added)
         End Sub
     End Class
 End Namespace

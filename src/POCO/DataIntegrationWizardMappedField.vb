@@ -1,8 +1,8 @@
 Imports System.ComponentModel
 Imports DevExpress.XtraEditors.Mask.Design
-Imports BrateNo.Common.Core
-Imports BrateNo.Common.Entities
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.Core
+Imports DocuPro.Common.Entities
+Imports DocuPro.Common.POCO
 
 Namespace POCO
     <Serializable>

@@ -1,6 +1,6 @@
 Imports DataIntegrationWizard.Enums
-Imports BrateNo.Common
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common
+Imports DocuPro.Common.POCO
 
 Namespace POCO
 

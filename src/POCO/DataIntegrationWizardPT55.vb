@@ -1,5 +1,5 @@
 Imports DataIntegrationWizard.Entities
-Imports BrateNo.Common.Entities
+Imports DocuPro.Common.Entities
 
 Namespace POCO
     Public Class DataIntegrationWizardPT55
@@ -25,7 +25,7 @@ Namespace POCO
         End Sub
         Public Sub ValidatePT55Record()
             ' A new service is built from the stored connection string on every call.
-            Dim instrumentService As New BrateNo.Services.InstrumentService(ConnectionString)
+            Dim instrumentService As New DocuPro.Services.InstrumentService(ConnectionString)
             ' A blank instrument name leaves ShouldCreate, ShouldSkip and
             ' IsInstrumentPT55Instrument all False.
             If Not String.IsNullOrWhiteSpace(InstrumentName) Then

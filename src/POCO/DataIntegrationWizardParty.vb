@@ -1,7 +1,7 @@
 Imports DataIntegrationWizard.Entities
-Imports BrateNo.Common
-Imports BrateNo.Common.Entities
-Imports BrateNo.Common.Enums
+Imports DocuPro.Common
+Imports DocuPro.Common.Entities
+Imports DocuPro.Common.Enums
 Imports NameParser
 
 Namespace POCO

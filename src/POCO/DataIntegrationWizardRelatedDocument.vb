@@ -1,5 +1,5 @@
-Imports BrateNo.Common.Entities
-Imports BrateNo.Services
+Imports DocuPro.Common.Entities
+Imports DocuPro.Services
 
 Namespace POCO
     ''' <summary>

@@ -1,5 +1,5 @@
 Imports DataIntegrationWizard.Enums
-Imports BrateNo.Common.Enums
+Imports DocuPro.Common.Enums
 
 Namespace POCO
 Public Class DataIntegrationWizardSettings

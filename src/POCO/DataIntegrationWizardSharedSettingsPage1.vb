@@ -1,7 +1,7 @@
-Imports BrateNo.Common.Enums
+Imports DocuPro.Common.Enums
 Imports DevExpress.XtraWizard
 Imports DataIntegrationWizard.Enums
-Imports BrateNo.Services
+Imports DocuPro.Services
 
 Namespace POCO
 Public Class DataIntegrationWizardSharedSettingsPage1

@@ -1,4 +1,4 @@
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.POCO
 Imports DataIntegrationWizard.POCO
 
 Namespace POCO
@@ -13,7 +13,7 @@ Namespace POCO
         Property InvalidFields As List(Of DataIntegrationWizardValueOutOfRangeFields)
         Property Lines As List(Of String)
 
-        Property DuplicateLines As List(Of BrateNo.Common.POCO.StringIntegerContainer)
+        Property DuplicateLines As List(Of DocuPro.Common.POCO.StringIntegerContainer)
 
         Property LinesWithExtraFields As List(Of String)
         Property LinesWithMissingFields As List(Of String)
@@ -26,7 +26,7 @@ Namespace POCO
             TruncatedFields = New List(Of DataIntegrationWizardFieldThatExceedsMaxLength)
             InvalidFields = New List(Of DataIntegrationWizardValueOutOfRangeFields)
             Lines = New List(Of String)
-            DuplicateLines = New List(Of BrateNo.Common.POCO.StringIntegerContainer)
+            DuplicateLines = New List(Of DocuPro.Common.POCO.StringIntegerContainer)
             LinesWithExtraFields = New List(Of String)
             LinesWithMissingFields = New List(Of String)
         End Sub

@@ -1,4 +1,4 @@
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.POCO
 Imports DataIntegrationWizard.POCO
 
 Namespace POCO
@@ -14,7 +14,7 @@ Namespace POCO
         Property ModifiedFields As List(Of DataIntegrationWizardModifiedField)
         Property Lines As List(Of String)
 
-        Property DuplicateLines As List(Of BrateNo.Common.POCO.StringIntegerContainer)
+        Property DuplicateLines As List(Of DocuPro.Common.POCO.StringIntegerContainer)
 
         Property LinesWithExtraFields As List(Of String)
         Property LinesWithMissingFields As List(Of String)
@@ -29,7 +29,7 @@ Namespace POCO
             InvalidFields = New List(Of DataIntegrationWizardValueOutOfRangeFields)
             ModifiedFields = New List(Of DataIntegrationWizardModifiedField)
             Lines = New List(Of String)
-            DuplicateLines = New List(Of BrateNo.Common.POCO.StringIntegerContainer)
+            DuplicateLines = New List(Of DocuPro.Common.POCO.StringIntegerContainer)
             LinesWithExtraFields = New List(Of String)
             LinesWithMissingFields = New List(Of String)
         End Sub

@@ -1,4 +1,4 @@
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.POCO
 Imports DataIntegrationWizard.POCO
 
 Namespace POCO

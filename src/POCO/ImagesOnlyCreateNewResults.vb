@@ -1,5 +1,5 @@
 Imports DataIntegrationWizard.POCO
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.POCO
 
 Namespace POCO
    Public Class ImagesOnlyCreateNewResults

@@ -1,6 +1,6 @@
 Imports DataIntegrationWizard.POCO
-Imports BrateNo.Common.Entities
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.Entities
+Imports DocuPro.Common.POCO
 Imports MoreLinq
 
 Namespace POCO

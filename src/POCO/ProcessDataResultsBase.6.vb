@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports MoreLinq
 Imports DevExpress.Utils
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.POCO
 
 Namespace POCO
 Partial Public Class ProcessDataResultsBase

@@ -7,8 +7,8 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraGrid.Views.Grid.ViewInfo
-Imports BrateNo.Common.POCO.Lookups
-Imports BrateNo.Common.Utilities
+Imports DocuPro.Common.POCO.Lookups
+Imports DocuPro.Common.Utilities
 Imports NameParser.Parse
 Imports ExcelDataReader
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement.Window

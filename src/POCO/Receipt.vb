@@ -1,6 +1,6 @@
-Imports BrateNo.Common.Entities
-Imports BrateNo.Common.POCO
-Imports BrateNo.Services
+Imports DocuPro.Common.Entities
+Imports DocuPro.Common.POCO
+Imports DocuPro.Services
 
 Namespace POCO
     ''' <summary>

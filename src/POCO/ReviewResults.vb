@@ -46,10 +46,10 @@ Namespace POCO
                         doc.ValidateImage(fileInfo, SourceFilesInSourceDirectory, DuplicateSourceFiles)
                     End If
                 Else
-                    SourceFilesInSourceDirectory.Add(New BrateNo.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
+                    SourceFilesInSourceDirectory.Add(New DocuPro.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
                 End If
             Else
-                SourceFilesInSourceDirectory.Add(New BrateNo.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
+                SourceFilesInSourceDirectory.Add(New DocuPro.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
             End If
 
         End Sub
@@ -125,10 +125,10 @@ Namespace POCO
                         doc.AnalyzeImage(fileInfo, SourceFilesInSourceDirectory, DuplicateSourceFiles)
                     End If
                 Else
-                    SourceFilesInSourceDirectory.Add(New BrateNo.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
+                    SourceFilesInSourceDirectory.Add(New DocuPro.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
                 End If
             Else
-                SourceFilesInSourceDirectory.Add(New BrateNo.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
+                SourceFilesInSourceDirectory.Add(New DocuPro.Common.POCO.Lookups.StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
             End If
 
         End Sub

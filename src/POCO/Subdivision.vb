@@ -1,6 +1,6 @@
 Imports DataIntegrationWizard.Enums
-Imports BrateNo.Common.Entities
-Imports BrateNo.Common.POCO
+Imports DocuPro.Common.Entities
+Imports DocuPro.Common.POCO
 
 Namespace POCO
 
@@ -49,7 +49,7 @@ Public Class Subdivision
 
         LineText = String.Join($"{UserSettings.SharedSettingsPage1.DataFileDelimiter}", lineParts.ToArray())
 
-        Dim subdivisionFieldIndex = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso CType(mf.MappedMelriBexField.Field, BrateNoSubdivisionFields) = BrateNoSubdivisionFields.Name).SingleOrDefault().FieldIndex
+        Dim subdivisionFieldIndex = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso CType(mf.MappedMelriBexField.Field, DataIntegrationWizardMelriBexFields) = DataIntegrationWizardMelriBexFields.SubdivisionName).SingleOrDefault().FieldIndex
         Dim trimmedValue As String = lineParts(subdivisionFieldIndex).Trim()
 
         SubdivisionEntity = New SubdivisionEntity With {.Name = trimmedValue}
@@ -64,7 +64,7 @@ Public Class Subdivision
         MappedSubdivisionName = trimmedValue
 
         If UserSettings.SharedSettingsPage1.LegalIndexing = Enums.LegalIndexingOptions.CityAndSubdivision Then
-            Dim cityFieldMapping = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso CType(mf.MappedMelriBexField.Field, BrateNoSubdivisionFields) = BrateNoSubdivisionFields.City).SingleOrDefault()
+            Dim cityFieldMapping = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso CType(mf.MappedMelriBexField.Field, DataIntegrationWizardMelriBexFields) = DataIntegrationWizardMelriBexFields.City).SingleOrDefault()
 
             If cityFieldMapping IsNot Nothing Then
                 MappedCityName = lineParts(cityFieldMapping.FieldIndex).Trim()
