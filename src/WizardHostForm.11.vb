@@ -86,6 +86,7 @@ Partial Public Class WizardHostForm
     Private Function _ProcessDeleteFromFile(args As DataIntegrationWizardArgs) As DeleteDataResults
         StartTime = Now
         Dim deleting As New DeleteDataResults(DatabaseSettingsControlMain.SelectedDatabase.ConnectionString, PersistedData)
+        deleting.IsValidating = args.IsValidating
 
         Dim currentLine As Integer = 1
         Dim totalLineCount As Integer = File.ReadLines(PersistedData.SharedSettingsPage1.DataFile).Count()
@@ -118,6 +119,8 @@ Partial Public Class WizardHostForm
         deleting.LinesInFile = currentLine - 1
         EndTime = Now
         If Not _integrationWorker.CancellationPending Then
+            deleting.ReportDeleteDataResults(args, StartTime, EndTime)
+            Process.Start("explorer.exe", PersistedData.SharedSettingsPage1.OutputFileFolder)
         End If
         Return deleting
     End Function

@@ -89,7 +89,7 @@ Partial Public Class WizardHostForm
 
             Select Case PersistedData.Step2Choice
                 Case Enums.DataIntegrationWizardStep2Choice.CreateNew,
-                     Enums.DataIntegrationWizardStep2Choice.ModifyPrevious,
+                     Enums.DataIntegrationWizardStep2Choice.UpdateIndexingOnExisting,
                      Enums.DataIntegrationWizardStep2Choice.Analysis
                     'This will be revisited depending on whether or not
                     'indexing is the case.

@@ -355,10 +355,10 @@ Partial Public Class WizardHostForm
                             Case DataIntegrationWizardStep1Choice.CitiesImport
                             Case DataIntegrationWizardStep1Choice.SubdivisionsImport
                                 'Remember that the name field is required for importing Subdivisions so we just need to make sure its mapped.
-                                Dim nameField = PersistedData.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) (item.MappedMelriBexField IsNot Nothing) AndAlso item.MappedMelriBexField.Field = MelriBexDataFields.SubDivision_Name)
+                                Dim nameField = PersistedData.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) (item.MappedMelriBexField IsNot Nothing) AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.SubdivisionName)
 
                                 'Legal lot and block names are not required and work best as a tuple. Wee need to check if they are mapped in the event the user wants to import those as well.
-                                Dim lotField = PersistedData.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) (item.MappedMelriBexField IsNot Nothing) AndAlso item.MappedMelriBexField.Field = MelriBexDataFields.SubDivision_Code)
+                                Dim lotField = PersistedData.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) (item.MappedMelriBexField IsNot Nothing) AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.SubdivisionCode)
 
 
                                 If nameField Is Nothing Then

@@ -286,7 +286,7 @@ Partial Public Class WizardHostForm
             HaveDataOptionsChanged = True
         End If
         If Not String.IsNullOrWhiteSpace(PersistedData.SharedSettingsPage1.DataFileDelimiter) AndAlso
-           Not PersistedData.SharedSettingsPage1.DataFileDelimiter.Equals(_GetDelimiter(), StringComparison.OrdinalIgnoreCase) Then
+           Not PersistedData.SharedSettingsPage1.DataFileDelimiter.Equals(If(_GetDelimiter() = vbTab, "vbTab", CStr(_GetDelimiter())), StringComparison.OrdinalIgnoreCase) Then
 
             HaveDataOptionsChanged = True
         End If

@@ -42,31 +42,6 @@ Partial Public Class WizardHostForm
     Private Const field_mappings_prefix As String = "Field_Mappings_"
     Private Const event_source As String = "Data Integration Wizard"
 
-    Public Property BaseTitle As String
-
-    Private Property IsLoadingSharedSettingsList As Boolean
-
-    Private Property IsLoadingFieldMappingsList As Boolean
-
-    Private Property IsValidating As Boolean
-
-    Private Property SecondaryTitle As String
-
-    Private Property PersistedData As DataIntegrationWizardSettings
-
-    Private Property WasValidated As Boolean
-
-    Private Property HaveDataOptionsChanged As Boolean
-
-    ''' <summary>
-    ''' Until they are set, this and EndTime hold the default DateTime value. A duration
-    ''' computed before both are assigned has no meaning, so take EndTime minus StartTime only
-    ''' after both have been set for the same run.
-    ''' </summary>
-    Private Property StartTime As DateTime
-
-    Private Property EndTime As DateTime
-
     Private components As System.ComponentModel.IContainer
 
 End Class

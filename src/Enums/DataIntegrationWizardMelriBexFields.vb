@@ -524,6 +524,26 @@ Namespace Enums
 
 #End Region
 
+#Region "1500 - Special processing"
+
+        ''' <summary>
+        ''' Fields that Document gives special processing (quotes and commas kept, leading zeros
+        ''' removed, "0" read as blank).
+        ''' </summary>
+        <Description("Legal: Map Name")>
+        MapName = 1500
+
+        <Description("Document: Pages")>
+        Pages = 1501
+
+        <Description("PT55: Acres")>
+        PTAcres = 1502
+
+        <Description("PT55: District")>
+        PTDistrict = 1503
+
+#End Region
+
     End Enum
 
 End Namespace

@@ -80,12 +80,15 @@ Public Module ImportHelpers
     ''' <summary>
     '''     Splits a delimited line into its constituent fields.
     ''' </summary>
-    Public Function SplitDelimitedLine(line As String, delimiter As Char) As String()
+    Public Function SplitDelimitedLine(line As String, delimiter As String) As String()
         ' An empty line gives zero fields. StringSplitOptions.None keeps empty fields, so "a,,b"
         ' yields three and indexes still match columns.
         If String.IsNullOrEmpty(line) Then Return New String() {}
+        ' The settings store a tab delimiter as the text "vbTab"; any other text splits on its
+        ' first character.
+        Dim separator As Char = If(String.Equals(delimiter, "vbtab", StringComparison.OrdinalIgnoreCase), ControlChars.Tab, delimiter(0))
         ' Note: This basic implementation does not handle qualifier characters (e.g., quotes).
-        Return line.Split(New Char() {delimiter}, StringSplitOptions.None)
+        Return line.Split(New Char() {separator}, StringSplitOptions.None)
     End Function
 End Module
 End Namespace

@@ -22,7 +22,7 @@ Namespace POCO
             Me.MappedRelatedDocumentExistInMelriBex = True
 
             ' RelatedDocument must be mapped, or reading FieldIndex throws.
-            Dim relatedDocumentField = wizardSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.RelatedDocument).SingleOrDefault
+            Dim relatedDocumentField = wizardSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.RelatedDocNumber).SingleOrDefault
             Me.RelatedDocumentNumberFieldIndex = relatedDocumentField.FieldIndex
             Me.LineNumber = dataFileLineNumber
 

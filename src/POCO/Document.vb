@@ -42,8 +42,8 @@ Public Class Document
         AreLegalFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("legals", StringComparison.OrdinalIgnoreCase))
         ArePartyFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("parties", StringComparison.OrdinalIgnoreCase))
         AreBirthAndDeathFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("birthanddeath", StringComparison.OrdinalIgnoreCase))
-        Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.Instrument_Name).SingleOrDefault
-        Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.Code).SingleOrDefault
+        Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.InstrumentName).SingleOrDefault
+        Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.InstrumentCode).SingleOrDefault
         IsInstrumentNameFieldMapped = instrumentNameField IsNot Nothing
         IsInstrumentCodeFieldMapped = instrumentCodeField IsNot Nothing
         Dim customerNameField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.CustomerName).SingleOrDefault
@@ -538,7 +538,7 @@ Public Class Document
             ' objects are reset at the start of each row, so this column must follow the party and
             ' legal columns in the mapping order. CInt rounds to even, so "2.5" becomes 2. An
             ' overflowing value throws, and ParseFieldValues then drops the document.
-            Case IsNumeric(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.ProcessOrder
+            Case IsNumeric(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.SortOrder
                 If _newGrantor IsNot Nothing AndAlso _newGrantor.Party IsNot Nothing Then
                     _newGrantor.Party.SortOrder = CInt(fieldValue)
                 End If
@@ -600,7 +600,7 @@ Public Class Document
     End Sub
     Private Sub _AnalyzeDateField(mappedField As DataIntegrationWizardMappedField, fieldValue As String, lineNumber As Integer)
         Try
-            If mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.Time AndAlso IsDate(fieldValue) Then
+            If mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.RecordTime AndAlso IsDate(fieldValue) Then
                 Dim dateFieldValue As Date = CDate(fieldValue)
 
                 ' Dates outside the SQL datetime range are reported. For example, 1/1/1700 parses
@@ -624,7 +624,7 @@ Public Class Document
                              })
                 End If
 
-            ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Time Then
+            ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordTime Then
                 ' A time alone is judged by prefixing the minimum SQL date. For example, "2:30 PM"
                 ' is tested as that date plus 2:30 PM.
                 Dim dateWithFieldValue As String = $"{SqlDateTime.MinValue.Value.ToShortDateString} {fieldValue}"
@@ -685,13 +685,13 @@ Public Class Document
     Private Sub _AnalyzeStringField(mappedField As DataIntegrationWizardMappedField, fieldValue As String, defaultNotes As String, lineNumber As Integer)
         'If field is NOTES (30), only add default notes to the value on FIRST line of data
         '-------------------------------------------------------------------------------
-        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Notes AndAlso Not _line1Processed AndAlso Not String.IsNullOrWhiteSpace(defaultNotes) Then
+        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocumentNotes AndAlso Not _line1Processed AndAlso Not String.IsNullOrWhiteSpace(defaultNotes) Then
             fieldValue = $"{fieldValue}{Environment.NewLine}{defaultNotes.Trim}"
             ' The leading line break is removed, so an empty source value leaves only the default
             ' notes.
             fieldValue = fieldValue.TrimStart(Environment.NewLine)
 
-        ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Notes AndAlso _line1Processed Then
+        ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocumentNotes AndAlso _line1Processed Then
             fieldValue = String.Empty
         End If
 
@@ -795,7 +795,7 @@ Public Class Document
         End If
     End Sub
     Private Sub _ValidateRelatedDocument(lineParts As String(), ByRef alreadyProcessedDocuments As List(Of String))
-        Dim relatedDocField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.RelatedDocument).SingleOrDefault '<-- Related Document Number
+        Dim relatedDocField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.RelatedDocNumber).SingleOrDefault '<-- Related Document Number
         If relatedDocField IsNot Nothing Then _RelatedDocument.ValidateFieldValues(lineParts, alreadyProcessedDocuments)
     End Sub
     Private Sub _SetMappedCustomerName(lineParts As String())
@@ -892,7 +892,7 @@ Public Class Document
 
         'Apply default value for date based on user selection
         '-------------------------------------------------------------------------------------------
-        If Not DocumentEntity.DocumentDate.HasValue AndAlso UserSettings.SharedSettingsPage1.DefaultDocumentDateOption = DocumentDateDefaultOptions.CurrentDateWhenNotMapped Then
+        If Not DocumentEntity.DocumentDate.HasValue AndAlso UserSettings.SharedSettingsPage1.DefaultDocumentDateOption = DocumentDateDefaultOptions.CurrentDate Then
             DocumentEntity.DocumentDate = Now
         End If
 
@@ -1006,7 +1006,7 @@ Public Class Document
         ' A related document is read from the first row only. The value is blanked afterwards, so
         ' the reflection setter below writes nothing for it. A match in the same department stores
         ' its id. No match keeps the number and sets the id to 0.
-        If Not _line1Processed AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RelatedDocument AndAlso Not String.IsNullOrWhiteSpace(preProcessedValue) Then
+        If Not _line1Processed AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RelatedDocNumber AndAlso Not String.IsNullOrWhiteSpace(preProcessedValue) Then
             If RelatedDocument Is Nothing Then
                 RelatedDocument = New DataIntegrationWizardRelatedDocument(UserSettings, ConnectionString, lineNumber)
                 RelatedDocument.IsValid = True
@@ -1030,7 +1030,7 @@ Public Class Document
         ' RecordedDate is handled here rather than by reflection. A value that parses is used as
         ' is. Otherwise the date part of DefaultRecordDate is used, and that setting must then
         ' have a value, because .Value is read without a check.
-        If Not _line1Processed AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordedDate Then
+        If Not _line1Processed AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordDate Then
             If DocumentEntity IsNot Nothing Then
                 Dim dateTimeFieldValue As DateTime
                 If DateTime.TryParse(preProcessedValue, dateTimeFieldValue) Then
@@ -1044,11 +1044,11 @@ Public Class Document
                 ' When no Time field is mapped, the default record time replaces whatever time the
                 ' value carried. For example, "3/4/2020 14:10" with a default of 09:30 becomes
                 ' 3/4/2020 09:30:00.
-                If Not UserSettings.MappedFieldSettings.MappedFields.Any(Function(f) f.MappedMelriBexField IsNot Nothing AndAlso f.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Time) Then
+                If Not UserSettings.MappedFieldSettings.MappedFields.Any(Function(f) f.MappedMelriBexField IsNot Nothing AndAlso f.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordTime) Then
                     DocumentEntity.DateRecorded = New DateTime(DocumentEntity.DateRecorded.Value.Year, DocumentEntity.DateRecorded.Value.Month, DocumentEntity.DateRecorded.Value.Day, UserSettings.SharedSettingsPage1.DefaultRecordTime.Hour, UserSettings.SharedSettingsPage1.DefaultRecordTime.Minute, UserSettings.SharedSettingsPage1.DefaultRecordTime.Second, UserSettings.SharedSettingsPage1.DefaultRecordTime.Millisecond)
                 End If
             End If
-        ElseIf Not _line1Processed AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Time Then
+        ElseIf Not _line1Processed AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordTime Then
             ' Time only adjusts a DateRecorded that is already set. RecordedDate must therefore
             ' come before Time in the mapping order, or the time on the first row is dropped.
             If DocumentEntity IsNot Nothing AndAlso DocumentEntity.DateRecorded IsNot Nothing Then
@@ -1060,13 +1060,13 @@ Public Class Document
                 End If
             End If
         ElseIf Not _line1Processed OrElse
-               (mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.Notes AndAlso
-                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.RecordedDate AndAlso
-                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.Time AndAlso
-                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.DateRecorded AndAlso
+               (mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.DocumentNotes AndAlso
+                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.RecordDate AndAlso
+                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.RecordTime AndAlso
+                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.RecordDateTime AndAlso
                 mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.DocumentDate AndAlso
-                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.Code AndAlso
-                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.Instrument_Name) Then
+                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.InstrumentCode AndAlso
+                mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.InstrumentName) Then
             '+-----------------------------------------------------+
             '|  Finally set the property based on this fields
             '|  FieldType...
@@ -1085,12 +1085,12 @@ Public Class Document
             'If field is NOTES (30), add default notes to the field value if
             'default notes contain a value...only adds on line 1
             '-------------------------------------------------------------------------------
-            If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Notes AndAlso Not _line1Processed AndAlso Not String.IsNullOrWhiteSpace(UserSettings.SharedSettingsPage1.Notes) Then
+            If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocumentNotes AndAlso Not _line1Processed AndAlso Not String.IsNullOrWhiteSpace(UserSettings.SharedSettingsPage1.Notes) Then
                 ' Default notes are appended only on the first row. On later rows the notes value
                 ' is emptied, so repeated notes are not stored.
                 fieldValue = $"{fieldValue}{Environment.NewLine}{UserSettings.SharedSettingsPage1.Notes.Trim}"
                 fieldValue = fieldValue.TrimStart(Environment.NewLine)
-            ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Notes AndAlso _line1Processed Then
+            ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocumentNotes AndAlso _line1Processed Then
                 fieldValue = String.Empty
             End If
 
@@ -1145,14 +1145,14 @@ Public Class Document
         'mapped, we will process the recorded date using the
         'default time
         '--------------------------------------------------------
-        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DateRecorded AndAlso Not IsDate(fieldValue) AndAlso UserSettings.Step2Choice <> DataIntegrationWizardStep2Choice.Analysis Then
+        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordDateTime AndAlso Not IsDate(fieldValue) AndAlso UserSettings.Step2Choice <> DataIntegrationWizardStep2Choice.Analysis Then
             Dim recordDate = _GetRecordDate()
             fieldValue = recordDate.ToString
         Else 'If multiple fields map to a date with no time, assign the default time
             ' A midnight time is treated as "no time given" and replaced by the default time. The
             ' check compares against the current culture's short time text, so it matches only
             ' where that text reads "12:00 AM".
-            If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DateRecorded AndAlso
+            If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordDateTime AndAlso
                 IsDate(fieldValue) AndAlso
                 CDate(fieldValue).ToShortTimeString.Equals("12:00 AM", StringComparison.OrdinalIgnoreCase) AndAlso
                 UserSettings.Step2Choice <> DataIntegrationWizardStep2Choice.Analysis Then
@@ -1162,14 +1162,14 @@ Public Class Document
             End If
         End If
 
-        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Time AndAlso String.IsNullOrWhiteSpace(fieldValue) Then
+        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.RecordTime AndAlso String.IsNullOrWhiteSpace(fieldValue) Then
             fieldValue = UserSettings.SharedSettingsPage1.DefaultRecordTime.ToLongTimeString()
         End If
 
         'Apply default value for date based on user selection
         '-------------------------------------------------------------------------------------------
         If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocumentDate AndAlso Not IsDate(fieldValue) Then
-            If UserSettings.SharedSettingsPage1.DefaultDocumentDateOption = DocumentDateDefaultOptions.CurrentDateWhenNotMapped Then
+            If UserSettings.SharedSettingsPage1.DefaultDocumentDateOption = DocumentDateDefaultOptions.CurrentDate Then
                 fieldValue = Now.ToString
             Else
                 fieldValue = String.Empty
@@ -1190,7 +1190,7 @@ Public Class Document
 
         'Clean up female/f AND male/m designations
         '-------------------------------------------------------------------------------------
-        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Gender1 OrElse mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Gender2 Then
+        If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.BirthGender OrElse mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DeathGender Then
             If fieldValue.Trim.Equals("f", StringComparison.OrdinalIgnoreCase) Then
                 fieldValue = "female"
             ElseIf fieldValue.Trim.Equals("m", StringComparison.OrdinalIgnoreCase) Then
@@ -1408,7 +1408,7 @@ Public Class Document
                     ' Only the first AddressLine1 value is written directly. Later values for the
                     ' same field go through the reflection setter, which may combine them when
                     ' multiple source fields are allowed.
-                    If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.GrantorAddressLine1 AndAlso String.IsNullOrWhiteSpace(_newGrantor.PartyAddress.AddressLine1) Then
+                    If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.GrantorAddress1 AndAlso String.IsNullOrWhiteSpace(_newGrantor.PartyAddress.AddressLine1) Then
                         _newGrantor.PartyAddress.AddressLine1 = If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue)
                     Else
                         _SetPropertyValueFromString(_newGrantor.PartyAddress, mappedField, fieldValue, reflectionProperty)
@@ -1420,7 +1420,7 @@ Public Class Document
                     End If
                     If _newGrantee.PartyAddress Is Nothing Then _newGrantee.PartyAddress = New PartyAddressEntity
 
-                    If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.GranteeAddressLine1 AndAlso String.IsNullOrWhiteSpace(_newGrantee.PartyAddress.AddressLine1) Then
+                    If mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.GranteeAddress1 AndAlso String.IsNullOrWhiteSpace(_newGrantee.PartyAddress.AddressLine1) Then
                         _newGrantee.PartyAddress.AddressLine1 = If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue)
                     Else
                         _SetPropertyValueFromString(_newGrantee.PartyAddress, mappedField, fieldValue, reflectionProperty)
@@ -1564,11 +1564,11 @@ Public Class Document
 
         ElseIf mappedField.MappedMelriBexField.TableName.Equals("instruments", StringComparison.OrdinalIgnoreCase) Then
             Dim instrumentId As Integer?
-            If Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Instrument_Name Then
+            If Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentName Then
                 instrumentId = _instrumentService.GetInstrumentIdByName(fieldValue)
-            ElseIf Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Code Then
+            ElseIf Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentCode Then
                 instrumentId = _instrumentService.GetInstrumentIdByCode(fieldValue)
-            ElseIf Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Code Then
+            ElseIf Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentCode Then
                 instrumentId = _instrumentService.GetInstrumentIdByCode(fieldValue)
             End If
             If instrumentId IsNot Nothing Then
@@ -1584,8 +1584,8 @@ Public Class Document
                 '---------------------------------------------------------------------
                 If UserSettings.Step2Choice <> DataIntegrationWizardStep2Choice.Analysis AndAlso UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                     Dim ins As InstrumentEntity = New InstrumentEntity
-                    ins.Code = If(mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Code, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue), String.Empty)
-                    ins.Name = If(mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Instrument_Name, If(UserSettings.SharedSettingsPage1.AllCaps, String.Format("{0}", fieldValue.ToUpper), String.Format("{0}", fieldValue)), String.Empty)
+                    ins.Code = If(mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentCode, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue), String.Empty)
+                    ins.Name = If(mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentName, If(UserSettings.SharedSettingsPage1.AllCaps, String.Format("{0}", fieldValue.ToUpper), String.Format("{0}", fieldValue)), String.Empty)
                     If String.IsNullOrWhiteSpace(ins.Name) Then ins.Name = If(UserSettings.SharedSettingsPage1.AllCaps, String.Format("{0}", ins.Code.ToUpper), String.Format("{0}", ins.Code))
                     If UserSettings.SharedSettingsPage1.AllCaps Then
                         ins.Code = ins.Code.ToUpper

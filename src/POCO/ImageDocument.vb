@@ -160,7 +160,7 @@ Public Class ImageDocument
                                                                        If(Me.UserSettings.SharedSettingsPage1.AllCaps,
                                                                           Me.UserSettings.SharedSettingsPage1.Notes.ToUpper,
                                                                           Me.UserSettings.SharedSettingsPage1.Notes),
-                                                                       If(Me.UserSettings.SharedSettingsPage1.DefaultDocumentDateOption = DocumentDateDefaultOptions.NowTyped, Now.Date, Nothing),
+                                                                       If(Me.UserSettings.SharedSettingsPage1.DefaultDocumentDateOption = DocumentDateDefaultOptions.CurrentDate, Now.Date, CType(Nothing, Date?)),
                                                                        _GetRecordDate(),
                                                                        Me.UserSettings.SharedSettingsPage1.InstrumentId,
                                                                        CType(Me.UserSettings.SharedSettingsPage1.ImageNameFormatId, ImageFileNameFormat),
@@ -261,7 +261,7 @@ Public Class ImageDocument
             ' document is "AB.12". With one period or none, nothing is assigned, and both ByRef
             ' values keep what they held, including the previous file's document number.
             If NumberOfPeriods > 1 Then
-                pageNumber = fileInfo.Name.ToLower.Replace(".tif", String.Empty).Split(".")(NumberOfPeriods - 1)
+                pageNumber = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split(".")(NumberOfPeriods - 1)
                 documentNumber = fileInfo.Name.Substring(0, fileInfo.Name.Length - (pageNumber.Length + fileInfo.Extension.Length + 1))
             End If
         End If
@@ -275,11 +275,12 @@ Public Class ImageDocument
             _SetDocumentNumberAndPageNumber(fileInfo, pageNumber, Me.DocumentNumber)
 
             'Set the CurrentPage for further processing
-            If Not String.IsNullOrWhiteSpace(Me.DocumentNumber) OrElse Not IsNumeric(pageNumber) Then
+            If Not String.IsNullOrWhiteSpace(Me.DocumentNumber) AndAlso IsNumeric(pageNumber) Then
                 ' An image already holding this page number is reused rather than added again. If
                 ' two images carry the number, SingleOrDefault throws and the catch below returns
                 ' False.
-                Me.CurrentPage = Me.Images.Where(Function(i) i.ImageEntity.PageNumber.Value = pageNumber).SingleOrDefault
+                Dim page As String = pageNumber
+                Me.CurrentPage = Me.Images.Where(Function(i) i.ImageEntity.PageNumber.Value = page).SingleOrDefault
 
                 If Me.CurrentPage Is Nothing Then
                     Me.CurrentPage = New Image(CInt(pageNumber),

@@ -46,10 +46,10 @@ Namespace POCO
             ' SingleOrDefault throws if a field is mapped more than once. The document number
             ' mapping's FieldIndex is read with no Nothing check. Unmapped instrument name,
             ' instrument code and customer name fields get -1.
-            Dim documentNumberField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocProFields.DocumentNumber)
-            Dim instrumentNameField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocProFields.InstrumentName)
-            Dim instrumentCodeField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocProFields.InstrumentCode)
-            Dim customerNameField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocProFields.ReceivedFrom)
+            Dim documentNumberField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocNumber)
+            Dim instrumentNameField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentName)
+            Dim instrumentCodeField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentCode)
+            Dim customerNameField As DataIntegrationWizardMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.CustomerName)
             Me.DocumentNumberFieldIndex = documentNumberField.FieldIndex
             Me.InstrumentNameFieldIndex = If(instrumentNameField IsNot Nothing, instrumentNameField.FieldIndex, -1)
             Me.InstrumentCodeFieldIndex = If(instrumentCodeField IsNot Nothing, instrumentCodeField.FieldIndex, -1)
@@ -74,8 +74,8 @@ Namespace POCO
             ' The handlers run on the publisher's thread, and the subscription does not keep this
             ' instance alive. Cities and subdivisions added while documents are processed go into
             ' the shared lists, so later documents see them. Dispose removes both subscriptions.
-            AppEvents.DocuProEventAggregator.GetEvent(Of CityAdded).Subscribe(AddressOf handle_city_added, ThreadOption.Publisher, False, Nothing)
-            AppEvents.DocuProEventAggregator.GetEvent(Of SubdivisionAdded).Subscribe(AddressOf handle_subdivision_added, ThreadOption.Publisher, False, Nothing)
+            AppEvents.DocuProEventAggregator.GetEvent(Of CityAdded).Subscribe(AddressOf handle_city_added, ThreadOption.PublisherThread, False, Nothing)
+            AppEvents.DocuProEventAggregator.GetEvent(Of SubdivisionAdded).Subscribe(AddressOf handle_subdivision_added, ThreadOption.PublisherThread, False, Nothing)
         End Sub
 
 #End Region

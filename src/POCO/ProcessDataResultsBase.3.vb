@@ -123,8 +123,8 @@ Namespace POCO
                 Dim count As Integer = 0
                 ' Parties are not deduplicated across documents. Documents with 2 and 1 grantors
                 ' give 3, even if a party appears in both.
-                For Each doc In Documents.Where(Function(d) (d.ShouldCreate OrElse d.ShouldUpdate) AndAlso (If(d.Parties IsNot Nothing, d.Parties.Any(Function(p) p.PartyType = WizardEnums.PartyType.Grantor), False))).ToList
-                    count += doc.Parties.Where(Function(p) p.PartyType = WizardEnums.PartyType.Grantor).Count
+                For Each doc In Documents.Where(Function(d) (d.ShouldCreate OrElse d.ShouldUpdate) AndAlso (If(d.Parties IsNot Nothing, d.Parties.Any(Function(p) p.PartyType = DocuPro.Common.Enums.PartyTypes.Grantor), False))).ToList
+                    count += doc.Parties.Where(Function(p) p.PartyType = DocuPro.Common.Enums.PartyTypes.Grantor).Count
                 Next
 
                 Return count
@@ -134,8 +134,8 @@ Namespace POCO
         Public ReadOnly Property NumberOfGranteesToCreate As Integer
             Get
                 Dim count As Integer = 0
-                For Each doc In Documents.Where(Function(d) (d.ShouldCreate OrElse d.ShouldUpdate) AndAlso (If(d.Parties IsNot Nothing, d.Parties.Any(Function(p) p.PartyType = WizardEnums.PartyType.Grantee), False))).ToList
-                    count += doc.Parties.Where(Function(p) p.PartyType = WizardEnums.PartyType.Grantee).Count
+                For Each doc In Documents.Where(Function(d) (d.ShouldCreate OrElse d.ShouldUpdate) AndAlso (If(d.Parties IsNot Nothing, d.Parties.Any(Function(p) p.PartyType = DocuPro.Common.Enums.PartyTypes.Grantee), False))).ToList
+                    count += doc.Parties.Where(Function(p) p.PartyType = DocuPro.Common.Enums.PartyTypes.Grantee).Count
                 Next
 
                 Return count

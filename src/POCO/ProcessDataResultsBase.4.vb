@@ -93,11 +93,11 @@ Namespace POCO
                 ' SingleOrDefault throws InvalidOperationException when more than one mapped field
                 ' targets the same MelriBex field, so each field may be mapped at most once.
                 Dim mapClassFieldExists As Boolean =
-                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Field.Class) IsNot Nothing
+                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.PT55) IsNot Nothing
                 Dim mapAssignedToExists As Boolean =
-                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Field.AssignedUser) IsNot Nothing
+                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.BirthGender) IsNot Nothing
                 Dim mapPartyTypeExists As Boolean =
-                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Field.PartyType) IsNot Nothing
+                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.DeathGender) IsNot Nothing
 
                 ' The lazy pattern removes each tag on its own and keeps the text between tags.
                 ' Example: "<b>Title</b>" becomes "Title". A tag spanning a line break is kept,
@@ -164,11 +164,11 @@ Namespace POCO
                 ' SingleOrDefault throws when more than one mapped field targets the same Document
                 ' Pro field, so each field may be mapped at most once.
                 Dim mapClassFieldExists As Boolean =
-                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Field.Class) IsNot Nothing
+                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.PT55) IsNot Nothing
                 Dim mapAssignedToExists As Boolean =
-                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Field.AssignedUser) IsNot Nothing
+                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.BirthGender) IsNot Nothing
                 Dim mapPartyTypeExists As Boolean =
-                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Field.PartyType) IsNot Nothing
+                            UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.DeathGender) IsNot Nothing
 
                 ' The lazy pattern removes each tag on its own and keeps the text between tags. A
                 ' tag spanning a line break is kept.

@@ -30,8 +30,8 @@ Namespace POCO
             ' SingleOrDefault throws if this gender field is mapped more than once. It returns
             ' Nothing when the field is not mapped, and the matching gender section is then
             ' skipped.
-            Dim godMode = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexDocumentFieldEnum.Death_GenderBorrower)
-            Dim skgGodMode = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexDocumentFieldEnum.Marriage_Spouse1Gender)
+            Dim godMode = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.BirthGender)
+            Dim skgGodMode = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DeathGender)
 
             Dim isRunningGodMode As Boolean = godMode IsNot Nothing
             Dim isRunningSkgGodMode As Boolean = skgGodMode IsNot Nothing
@@ -54,7 +54,7 @@ Namespace POCO
 
             ' Unknown subdivisions and cities are listed only when the AddAndLog option is chosen.
             ' Under any other option this block adds nothing.
-            If UserSettings.SharedSettingsPage1.LegalIndexing <> LegalIndexingOptions.None AndAlso
+            If UserSettings.SharedSettingsPage1.LegalIndexing <> LegalIndexingOptions.NoLegals AndAlso
                     UserSettings.SharedSettingsPage2.InvalidMappedSubdivisionOption = DataIntegrationWizardInvalidSubdivisionOptions.AddAndLog Then
                 If UserSettings.SharedSettingsPage1.LegalIndexing = LegalIndexingOptions.Subdivision Then
                     If SubdivisionsThatDoNotExistInMelriBex.Any Then
@@ -223,7 +223,7 @@ Namespace POCO
 
             ' Missing-name sections depend only on the legal indexing mode, not on the invalid
             ' subdivision option checked above.
-            If UserSettings.SharedSettingsPage1.LegalIndexing <> LegalIndexingOptions.None Then
+            If UserSettings.SharedSettingsPage1.LegalIndexing <> LegalIndexingOptions.NoLegals Then
                 If UserSettings.SharedSettingsPage1.LegalIndexing = LegalIndexingOptions.Subdivision Then
                     If SubdivisionsWhereNameNotProvided.Any Then
                         sb.AppendLine("*******************************************************************************")

@@ -222,7 +222,7 @@ Partial Public Class ProcessDataResultsBase
 
         ' Subdivision and city checks run only when legal indexing is enabled and the option is
         ' set to not add unknown subdivisions but log them.
-        If Not Me.UserSettings.SharedSettingsPage1.LegalIndexing = DataIntegrationWizard.Enums.LegalIndexingOptions.None Then
+        If Not Me.UserSettings.SharedSettingsPage1.LegalIndexing = DataIntegrationWizard.Enums.LegalIndexingOptions.NoLegals Then
             If Me.UserSettings.SharedSettingsPage2.InvalidMappedSubdivisionOption = DataIntegrationWizard.Enums.DataIntegrationWizardInvalidSubdivisionOptions.DoNotAddAndLog Then
                 If Me.UserSettings.SharedSettingsPage1.LegalIndexing = DataIntegrationWizard.Enums.LegalIndexingOptions.Subdivision Then
                     If Me.SubdivisionsThatDoNotExistInMelriBex.Any() Then

@@ -22,7 +22,7 @@ Partial Public Class ProcessDataResultsBase
         End If
 
         'SubdivisionCombinations or CitySubdivisionCombinations
-        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.None Then
+        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.NoLegals Then
             'LegalsWithSubdivision
             If UserSettings.SharedSettingsPage2.InvalidMappedSubdivisionOption = Enums.DataIntegrationWizardInvalidSubdivisionOptions.AddAndLog Then
                 If UserSettings.SharedSettingsPage1.LegalIndexing = Enums.LegalIndexingOptions.Subdivision Then
@@ -106,7 +106,7 @@ Partial Public Class ProcessDataResultsBase
                                                    Me.DocumentsWithMappedCustomersThatDoNotExistInMelriBex.Count.ToString("N0")))
         End If
 
-        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.None AndAlso
+        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.NoLegals AndAlso
        UserSettings.SharedSettingsPage2.InvalidMappedSubdivisionOption = Enums.DataIntegrationWizardInvalidSubdivisionOptions.DoNotAddAndLog Then
             'LegalsWithSubdivision
             If UserSettings.SharedSettingsPage1.LegalIndexing = Enums.LegalIndexingOptions.Subdivision Then
@@ -176,12 +176,12 @@ Partial Public Class ProcessDataResultsBase
                                                positiveActionText,
                                                NumberOfPartyAddressesToCreate.ToString("N0")))
 
-        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.None Then
+        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.NoLegals Then
             outputBuilder.AppendLine(String.Format("Number of legals that {0} created: {1}",
                                            positiveActionText,
                                            LegalsToCreate.Count.ToString("N0")))
         End If
-        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.None Then
+        If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.NoLegals Then
             outputBuilder.AppendLine(String.Format("Number of subdivisions that {0} created: {1}",
                                            positiveActionText,
                                            SubdivisionsToCreate.Count.ToString("N0")))

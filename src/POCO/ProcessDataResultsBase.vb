@@ -127,8 +127,8 @@ Partial Public Class ProcessDataResultsBase
             Dim instruments = Me.Documents.[Select](Function(doc) doc.Instrument).Where(Function(i) i IsNot Nothing AndAlso Not i.MappedInstrumentExistsInMelriBex).ToList
             ' SingleOrDefault throws if more than one mapped field points at the same MelriBex
             ' field, so each MelriBex field may be mapped at most once.
-            Dim instrumentNameFieldSetting = Me.UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentName).SingleOrDefault
-            Dim instrumentCodeFieldSetting = Me.UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentCode).SingleOrDefault
+            Dim instrumentNameFieldSetting = Me.UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentName).SingleOrDefault
+            Dim instrumentCodeFieldSetting = Me.UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode).SingleOrDefault
             Me.InstrumentNameFieldIndex = If(instrumentNameFieldSetting IsNot Nothing, instrumentNameFieldSetting.FieldIndex, -1)
             Me.InstrumentCodeFieldIndex = If(instrumentCodeFieldSetting IsNot Nothing, instrumentCodeFieldSetting.FieldIndex, -1)
             ' Duplicates are removed by instrument name only when the name field index is above

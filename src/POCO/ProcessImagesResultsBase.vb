@@ -290,7 +290,7 @@ Namespace POCO
                         ' is whatever follows the final dash. For "P1-D22-003.TIF" there are 2
                         ' dashes, the lowered name without extension is "p1-d22-003", and index 2
                         ' gives "003".
-                        Dim pageNumberWithExtension = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split("-")(dashes)
+                        Dim pageNumberWithExtension = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split("-"c)(dashes)
                         ' Cuts the page number, the extension and the separating dash off the end,
                         ' keeping everything before the last dash. For "P1-D22-003.TIF" (14
                         ' characters) this keeps 14 - (3 + 4 + 1) = 6 characters, "P1-D22". A name
@@ -306,11 +306,11 @@ Namespace POCO
                         ' needed before there is a separate page segment. With one dot or none the
                         ' method returns an empty string and the file is not recorded as invalid.
                         If dots > 1 Then
-                            ' Once ".tif" is removed one dot fewer remains, so index dots - 1 is
+                            ' Once the extension is removed one dot fewer remains, so index dots - 1 is
                             ' the last segment. For "P1.D22.003.tif", dots is 3 and the segment is
                             ' "003"; the next line then keeps 14 - (3 + 4 + 1) = 6 characters,
                             ' "P1.D22".
-                            Dim pageNumberWithExtension = fileInfo.Name.ToLower.Replace(".tif", String.Empty).Split(".")(dots - 1)
+                            Dim pageNumberWithExtension = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split("."c)(dots - 1)
                             documentNumber = fileInfo.Name.Substring(0, fileInfo.Name.Length - (pageNumberWithExtension.Length + fileInfo.Extension.Length + 1))
 
                         End If

@@ -46,18 +46,18 @@ Namespace POCO
             ' The document number field must be mapped exactly once. SingleOrDefault throws when
             ' two mapped fields match, and when none matches it returns Nothing, so the FieldIndex
             ' read below throws.
-            Dim documentNumberField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = MelriBexField.Document_Number)
+            Dim documentNumberField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.DocNumber)
             DocumentNumberFieldIndex = documentNumberField.FieldIndex
             ' A duplicate instrument name mapping makes SingleOrDefault throw. Leaving it unmapped
             ' only leaves IsInstrumentNameFieldMapped False, which hides the instrument name lines
             ' in the critical report.
-            Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = MelriBexField.Instrument_Name)
+            Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentName)
             If instrumentNameField IsNot Nothing Then
                 IsInstrumentNameFieldMapped = True
             End If
             ' Follows the same rule as the name lookup: no mapping leaves the flag False, and two
             ' mappings throw.
-            Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = MelriBexField.Instrument_Code)
+            Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode)
             If instrumentCodeField IsNot Nothing Then
                 IsInstrumentCodeFieldMapped = True
             End If
@@ -112,10 +112,10 @@ Namespace POCO
 
         Public ReadOnly Property ReceiptsWhereInstrumentDoesNotExist As List(Of Receipt)
             Get
-                ' This only counts receipts that are to be added and whose document exists. A
-                ' receipt with no document is reported once, under the missing-document check, and
-                ' not again here.
-                Return Receipts.Where(Function(r) r.ShouldAdd AndAlso r.DoesDocumentExist AndAlso Not r.DoesInstrumentExist).ToList()
+                ' This only counts receipts whose instrument was looked up: a positive total and an
+                ' existing document. A receipt with no document is reported once, under the
+                ' missing-document check, and not again here.
+                Return Receipts.Where(Function(r) r.ChargeTotal IsNot Nothing AndAlso r.ChargeTotal > 0 AndAlso r.DoesDocumentExist AndAlso Not r.DoesInstrumentExist).ToList()
             End Get
         End Property
 

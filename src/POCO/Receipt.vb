@@ -72,10 +72,10 @@ Namespace POCO
             HasMappedCustomerNamePopulated = False
 
             ' --- Isolate mapped fields - only bother with those that we will need for receipts ---
-            Dim mappedInstrumentName As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = InstrumentEntity.Fields.InstrumentName)
-            Dim mappedInstrumentCode As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = InstrumentEntity.Fields.InstrumentCode)
-            Dim mappedCustomerName As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = CustomerEntity.Fields.CustomerName)
-            Dim mappedChargeTotal As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = ReceiptEntity.Fields.ChargesTotal)
+            Dim mappedInstrumentName As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentName)
+            Dim mappedInstrumentCode As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode)
+            Dim mappedCustomerName As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.CustomerName)
+            Dim mappedChargeTotal As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.ChargeTotal)
 
             CustomerNameFieldIndex = mappedCustomerName.FieldIndex
             ChargeTotalFieldIndex = mappedChargeTotal.FieldIndex
@@ -185,7 +185,7 @@ Namespace POCO
 
                         ' --- determine whether the instrument exists ---
                         Dim existingInstrument As InstrumentEntity = Nothing
-                        If InstrumentNameMapped Then
+                        If InstrumentNameMapped OrElse Not InstrumentCodeMapped Then
                             existingInstrument = InstrumentService.GetInstrumentByName(Me.InstrumentName)
                         ElseIf InstrumentCodeMapped Then
                             existingInstrument = InstrumentService.GetInstrumentByCode(Me.InstrumentCode)
@@ -239,7 +239,7 @@ Namespace POCO
         ''' <summary>
         ''' Call this only after ValidateReceiptLine has left ShouldAdd True. Otherwise
         ''' ReceiptEntity or ChargeTotal may be Nothing, and the resulting exception ends up in
-        ''' SaveExceptionText.
+        ''' ProcessingExceptionText.
         ''' </summary>
         Public Sub SaveReceipt()
             Try
@@ -309,11 +309,11 @@ Namespace POCO
 
                 ' Whatever AddReceipt returns is stored as the save result. A thrown exception
                 ' goes to the same property and also clears ShouldAdd.
-                SaveExceptionText = ReceiptService.AddReceipt(ReceiptEntity, receiptItem, listTrans, Me.DocumentId)
+                ProcessingExceptionText = ReceiptService.AddReceipt(ReceiptEntity, receiptItem, listTrans, Me.DocumentId)
 
             Catch ex As Exception
                 ShouldAdd = False
-                SaveExceptionText = ex.ToString
+                ProcessingExceptionText = ex.ToString
             End Try
         End Sub
 

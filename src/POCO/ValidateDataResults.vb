@@ -28,12 +28,12 @@ Namespace POCO
             UserSettings = wizardSettings
             ' SingleOrDefault throws if the same target field is mapped to more than one column,
             ' so each of these fields may be mapped at most once.
-            Dim documentNumberField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = FieldEnum.DocumentNumber)
-            Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = FieldEnum.InstrumentName)
+            Dim documentNumberField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.DocNumber)
+            Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentName)
 
-            Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = FieldEnum.InstrumentCode)
+            Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode)
 
-            Dim customerNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = FieldEnum.CustomerName)
+            Dim customerNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.CustomerName)
 
             ' The document number column is required: unlike the optional fields below, it has no
             ' -1 fallback, so an unmapped document number fails here.
@@ -45,7 +45,7 @@ Namespace POCO
             _documentService = New DocumentService(dbConnectionString)
 
             'It'd be nice to tell me where this is needed... Because it's all validation that needs these things.
-            If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.DoNotIndex Then
+            If UserSettings.SharedSettingsPage1.LegalIndexing <> Enums.LegalIndexingOptions.NoLegals Then
                 Dim service = New LegalsService(dbConnectionString)
                 ExistingSubdivisions = service.GetSubdivisionGridItems(Nothing)
                 ExistingTRSRecords = service.GetTRSGridItems(New DocuPro.Common.Criteria.TRSCriteria)

@@ -2,7 +2,7 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports DataIntegrationWizard.Core.Common
 Imports DataIntegrationWizard.Enums
-Imports DocuPro.Common.Arguments
+Imports DataIntegrationWizard.Args
 Imports DocuPro.Common.Core
 Imports DocuPro.Common.Entities
 Imports DocuPro.Common.POCO
@@ -12,7 +12,7 @@ Namespace POCO
   ''' Collects the analysis of one data file, line by line, then writes the summary, critical-issue
   ''' and non-critical-issue reports. The lists only grow, so use one instance per file.
   ''' </summary>
-  Public Class DataIntegrationAnalyzeDataResults
+  Public Class AnalyzeDataResults
     Private Const analyze_data_summary_file_name As String = "Analyze Data - Summary"
     Private Const analyze_data_critical_issues_file_name As String = "Analyze Data - Critical Issues"
     Private Const analyze_data_non_critical_issues_file_name As String = "Analyze Data - Non Critical Issues"
@@ -29,7 +29,7 @@ Namespace POCO
 
     Public Property LinesInFile As Integer
 
-    Public Property Documents As New List(Of DataIntegrationWizardDocument)
+    Public Property Documents As New List(Of Document)
 
     ''' <summary>
     ''' Text of each line that passed the checks and was not a duplicate. It is the lookup set for
@@ -57,18 +57,18 @@ Namespace POCO
 
     Private Property ConnectionString As String
 
-    Private Property UserSettings As DataIntegrationWizardData
+    Private Property UserSettings As DataIntegrationWizardSettings
 
-    Public Sub New(ByVal dbConnectionString As String, ByVal wizardSettings As DataIntegrationWizardData)
+    Public Sub New(ByVal dbConnectionString As String, ByVal wizardSettings As DataIntegrationWizardSettings)
 
       UserSettings = wizardSettings
       ConnectionString = dbConnectionString
 
       ' Exactly one mapped field may target DocumentNumber. SingleOrDefault throws when two match,
       ' and the FieldIndex read below needs the match to exist.
-      Dim documentNumberField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocuProField.DocumentNumber)
+      Dim documentNumberField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.DocNumber)
 
-      Dim instrumentNameField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocuProField.InstrumentName)
+      Dim instrumentNameField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.InstrumentName)
 
       DocumentNumberFieldIndex = documentNumberField.FieldIndex
       ' -1 means no instrument name column is mapped. Each line then uses the default instrument
@@ -148,14 +148,14 @@ Namespace POCO
       If isDuplicateLine = False Then
 
         'Update or Create a new DataIntegrationDocument
-        Dim doc As DataIntegrationWizardDocument = Documents.SingleOrDefault(Function(d) d.DocumentEntity.DocumentNumber.Equals(documentNumber, StringComparison.OrdinalIgnoreCase) AndAlso d.DocumentEntity.DepartmentId = UserSettings.SharedSettingsPage1.DepartmentId)
+        Dim doc As Document = Documents.SingleOrDefault(Function(d) d.DocumentEntity.DocumentNumber.Equals(documentNumber, StringComparison.OrdinalIgnoreCase) AndAlso d.DocumentEntity.DepartmentId = UserSettings.SharedSettingsPage1.DepartmentId)
 
         If doc IsNot Nothing Then
           ' Each line of a document is analyzed separately, so a document built from several lines
           ' records issues under each line's own number.
           doc.AnalyzeFieldValues(fields, lineNumber)
         Else
-          Dim newDoc As New DataIntegrationWizardDocument(documentNumber, UserSettings, ConnectionString, New List(Of CityEntity), New List(Of SubdivisionEditItem))
+          Dim newDoc As New Document(documentNumber, UserSettings, ConnectionString, New List(Of CityEntity), New List(Of SubdivisionEditItem))
 
           Documents.Add(newDoc)
 
@@ -173,7 +173,8 @@ Namespace POCO
     ''' use them. All three files share the StartTime stamp, so one run's reports can be matched.
     ''' The sections read the results argument, while settings and times come from this instance.
     ''' </summary>
-    Public Sub ReportAnalyzeDataResults(ByVal args As DataIntegrationWizardDataArgs, ByVal results As DataIntegrationAnalyzeDataResults, ByVal processStartTime As Date, ByVal processEndTime As Date)
+    Public Sub ReportAnalyzeDataResults(ByVal args As DataIntegrationWizardArgs, ByVal processStartTime As Date, ByVal processEndTime As Date)
+      Dim results As AnalyzeDataResults = Me
 
       If Not IO.Directory.Exists(UserSettings.SharedSettingsPage1.OutputFileFolder) Then
         IO.Directory.CreateDirectory(UserSettings.SharedSettingsPage1.OutputFileFolder)
@@ -194,7 +195,7 @@ Namespace POCO
 
 #Region "Private Methods"
 
-    Private Sub _WriteAnalyzeDataNonCriticalIssueResults(ByVal args As DataIntegrationWizardDataArgs, ByVal results As DataIntegrationAnalyzeDataResults)
+    Private Sub _WriteAnalyzeDataNonCriticalIssueResults(ByVal args As DataIntegrationWizardArgs, ByVal results As AnalyzeDataResults)
 
       ' Nothing is written when there are no results or no settings.
       If results Is Nothing OrElse UserSettings Is Nothing Then
@@ -237,7 +238,7 @@ Namespace POCO
 
       If results.Documents.Any(Function(d) d.FieldsContainingFutureDates.Any()) Then
 
-        Dim orderedDocs As List(Of DataIntegrationWizardDocument) = results.Documents.Where(Function(d) d.FieldsContainingFutureDates.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
+        Dim orderedDocs As List(Of Document) = results.Documents.Where(Function(d) d.FieldsContainingFutureDates.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
         ' This counts fields, not documents. A document with three future-date fields adds 3.
         Dim numberOfFutureDateFields As Integer = orderedDocs.Sum(Function(d) d.FieldsContainingFutureDates.Count)
 
@@ -246,7 +247,7 @@ Namespace POCO
         text.AppendLine($"There were {numberOfFutureDateFields.ToString("N0")} date fields where the value contains a future date:")
         text.AppendLine()
 
-        For Each document As DataIntegrationWizardDocument In orderedDocs
+        For Each document As Document In orderedDocs
 
           text.AppendLine($"{vbTab}Document Number: {document.DocumentEntity.DocumentNumber}")
           ' The department comes from the settings because every document was matched on the
@@ -326,7 +327,7 @@ Namespace POCO
 
       If results.Documents.Any(Function(d) d.FieldsThatExceedMaxLength.Any()) Then
 
-        Dim orderedDocs As List(Of DataIntegrationWizardDocument) = results.Documents.Where(Function(d) d.FieldsThatExceedMaxLength.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
+        Dim orderedDocs As List(Of Document) = results.Documents.Where(Function(d) d.FieldsThatExceedMaxLength.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
         ' This sum counts fields. One line with two over-length fields adds 2.
         Dim numberOfValueOutOfRangeFields As Integer = orderedDocs.Sum(Function(d) d.FieldsThatExceedMaxLength.Count)
 
@@ -335,7 +336,7 @@ Namespace POCO
         text.AppendLine($"There were {numberOfValueOutOfRangeFields.ToString("N0")} lines that contain fields where the string value exceeds the max length allowed by the database:")
         text.AppendLine()
 
-        For Each document As DataIntegrationWizardDocument In orderedDocs
+        For Each document As Document In orderedDocs
 
           text.AppendLine($"{vbTab}Document Number: {document.DocumentEntity.DocumentNumber}")
           text.AppendLine($"{vbTab}Department: {UserSettings.SharedSettingsPage1.DepartmentName}")
@@ -370,7 +371,7 @@ Namespace POCO
 
     End Sub
 
-    Private Sub _WriteAnalyzeDataCriticalIssueResults(ByVal args As DataIntegrationWizardDataArgs, ByVal results As DataIntegrationAnalyzeDataResults)
+    Private Sub _WriteAnalyzeDataCriticalIssueResults(ByVal args As DataIntegrationWizardArgs, ByVal results As AnalyzeDataResults)
 
       Dim fileName As String = $"{analyze_data_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
       Dim fullPath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
@@ -453,7 +454,7 @@ Namespace POCO
 
       If results.Documents.Any(Function(d) d.FieldsWithValueOutOfRange.Any()) Then
 
-        Dim orderedDocs As List(Of DataIntegrationWizardDocument) = results.Documents.Where(Function(d) d.FieldsWithValueOutOfRange.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
+        Dim orderedDocs As List(Of Document) = results.Documents.Where(Function(d) d.FieldsWithValueOutOfRange.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
         Dim numberOfValueOutOfRangeFields As Integer = orderedDocs.Sum(Function(d) d.FieldsWithValueOutOfRange.Count)
 
         text.AppendLine("*******************************************************************************")
@@ -461,7 +462,7 @@ Namespace POCO
         text.AppendLine($"There were {numberOfValueOutOfRangeFields.ToString("N0")} lines that contain fields where the value is outside of the acceptable range:")
         text.AppendLine()
 
-        For Each document As DataIntegrationWizardDocument In orderedDocs
+        For Each document As Document In orderedDocs
 
           text.AppendLine($"{vbTab}Document Number: {document.DocumentEntity.DocumentNumber}")
           text.AppendLine($"{vbTab}Department: {UserSettings.SharedSettingsPage1.DepartmentName}")
@@ -488,7 +489,7 @@ Namespace POCO
 
       If results.Documents.Any(Function(d) d.FieldsWithInvalidDataTypes.Any()) Then
 
-        Dim orderedDocs As List(Of DataIntegrationWizardDocument) = results.Documents.Where(Function(d) d.FieldsWithInvalidDataTypes.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
+        Dim orderedDocs As List(Of Document) = results.Documents.Where(Function(d) d.FieldsWithInvalidDataTypes.Any()).OrderBy(Function(d) d.DocumentEntity.DocumentNumber).ToList()
         Dim numberOfInvalidTypeFields As Integer = orderedDocs.Sum(Function(d) d.FieldsWithInvalidDataTypes.Count)
 
         text.AppendLine("*******************************************************************************")
@@ -496,7 +497,7 @@ Namespace POCO
         text.AppendLine($"There were {numberOfInvalidTypeFields.ToString("N0")} lines that contain fields where the value does not match the expected data type:")
         text.AppendLine()
 
-        For Each document As DataIntegrationWizardDocument In orderedDocs
+        For Each document As Document In orderedDocs
 
           text.AppendLine($"{vbTab}Document Number: {document.DocumentEntity.DocumentNumber}")
           text.AppendLine($"{vbTab}Department: {UserSettings.SharedSettingsPage1.DepartmentName}")
@@ -530,7 +531,7 @@ Namespace POCO
 
     End Sub
 
-    Private Sub _WriteAnalyzeDataSummaryResults(ByVal args As DataIntegrationWizardDataArgs, ByVal results As DataIntegrationAnalyzeDataResults)
+    Private Sub _WriteAnalyzeDataSummaryResults(ByVal args As DataIntegrationWizardArgs, ByVal results As AnalyzeDataResults)
 
       If results Is Nothing OrElse UserSettings Is Nothing Then
         Exit Sub
