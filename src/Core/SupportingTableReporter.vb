@@ -37,7 +37,7 @@ Public Class SupportingTableReporter
         End If
 
         Using server As New RichEditDocumentServer()
-            Dim document As Document = server.Document
+            Dim document As DevExpress.XtraRichEdit.API.Native.Document = server.Document
             ' Styles are set up before any text is appended because AppendParagraph looks up
             ' "Heading 1" by name. If the lookup fails, the paragraph keeps its current style and
             ' drops out of the TOC.
@@ -145,7 +145,7 @@ Public Class SupportingTableReporter
     ''' Ensures that "Heading 1" and "Heading 2" paragraph styles exist
     ''' so TOC fields and navigation work correctly.
     ''' </summary>
-    Private Sub EnsureHeadingStyles(document As Document)
+    Private Sub EnsureHeadingStyles(document As DevExpress.XtraRichEdit.API.Native.Document)
         ' Remove direct formatting overrides from "Normal"
         Dim normalStyle = document.ParagraphStyles("Normal")
         If normalStyle IsNot Nothing Then
@@ -211,7 +211,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Appends a paragraph with the specified style name.
     ''' </summary>
-    Private Sub AppendParagraph(document As Document, styleName As String, text As String)
+    Private Sub AppendParagraph(document As DevExpress.XtraRichEdit.API.Native.Document, styleName As String, text As String)
         Dim range = document.AppendText(text)
         ' The text is appended first, so the last paragraph is the one holding it. The style must
         ' be applied before the newline below starts a fresh paragraph.
@@ -224,7 +224,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Inserts a page break at the end of the document.
     ''' </summary>
-    Private Sub InsertPageBreak(document As Document)
+    Private Sub InsertPageBreak(document As DevExpress.XtraRichEdit.API.Native.Document)
         ' Insert text containing a page break character at the end
         document.InsertText(document.Range.End, Chr(12))
     End Sub
@@ -232,7 +232,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Inserts a Word TOC field that will auto-populate from Heading 1 and Heading 2 styles.
     ''' </summary>
-    Private Sub InsertTocField(document As Document)
+    Private Sub InsertTocField(document As DevExpress.XtraRichEdit.API.Native.Document)
         Dim pos = document.Range.End
         ' \o "1-2" collects paragraphs at outline levels 1 and 2, which EnsureHeadingStyles gives
         ' to Heading 1 and Heading 2. \h makes each entry a hyperlink. The field's entries stay
@@ -260,7 +260,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Appends the Executive Summary table.
     ''' </summary>
-    Private Sub AppendSummaryTable(document As Document, result As ProcessingResult)
+    Private Sub AppendSummaryTable(document As DevExpress.XtraRichEdit.API.Native.Document, result As ProcessingResult)
         ' Determine row count based on operation
         Dim rowCount As Integer
         ' This row count must equal the rows the second Select fills: Analyze fills 4 (records,
@@ -350,7 +350,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Appends issues of a given severity grouped by category, each with its own table.
     ''' </summary>
-    Private Sub AppendIssuesBySeverity(document As Document, result As ProcessingResult, severity As SeverityLevel)
+    Private Sub AppendIssuesBySeverity(document As DevExpress.XtraRichEdit.API.Native.Document, result As ProcessingResult, severity As SeverityLevel)
         Dim issues = result.Issues.Where(Function(i) i.Severity = severity).ToList()
 
         If issues.Count = 0 Then
@@ -476,7 +476,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Appends the exceptions table (or "No exceptions occurred." if empty).
     ''' </summary>
-    Private Sub AppendExceptionsTable(document As Document, result As ProcessingResult)
+    Private Sub AppendExceptionsTable(document As DevExpress.XtraRichEdit.API.Native.Document, result As ProcessingResult)
         ' Exceptions are listed in their stored order, not sorted by line as issues are.
         If result.Exceptions.Count = 0 Then
             AppendParagraph(document, "Normal", "No exceptions occurred.")
@@ -517,7 +517,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Appends a configuration recap: connection string, table, fields, etc.
     ''' </summary>
-    Private Sub AppendConfigurationRecap(document As Document, result As ProcessingResult)
+    Private Sub AppendConfigurationRecap(document As DevExpress.XtraRichEdit.API.Native.Document, result As ProcessingResult)
         AppendParagraph(document, "Normal", $"Table Name: {result.TableName}")
         AppendParagraph(document, "Normal", $"Entity Friendly Name: {result.EntityFriendlyName}")
         ' The connection string is masked before being written, because the report is saved as a
@@ -575,7 +575,7 @@ Public Class SupportingTableReporter
     ''' <summary>
     ''' Sets the text of a table cell.
     ''' </summary>
-    Private Sub SetCellText(document As Document, table As Table, row As Integer, col As Integer, text As String)
+    Private Sub SetCellText(document As DevExpress.XtraRichEdit.API.Native.Document, table As Table, row As Integer, col As Integer, text As String)
         Dim cellRange = table.Rows(row).Cells(col).Range
         document.InsertText(cellRange.Start, text)
 

@@ -143,13 +143,14 @@ Namespace POCO
                         ' document is saved here once a line with a different number arrives. When
                         ' saveDocumentAfterProcessing is False, this method never saves the last
                         ' document in the file.
-                        If Me.Documents.Any() Then
-                            Dim previousDoc As Document = Me.Documents.Last()
+                        If Me.Documents.Any(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber)) Then
+                            Dim previousDoc As Document = Me.Documents.Last(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber))
 
                             If previousDoc.ShouldCreate Then previousDoc.SaveToDatabase()
                         End If
 
                         Dim documentToCreate As Document = New Document(documentNumber, Me.UserSettings, Me.ConnectionString, Me.ExistingCities, Me.ExistingSubdivisions)
+                        documentToCreate.ShouldUpdate = False
 
                         Me.Documents.Add(documentToCreate)
 
@@ -192,13 +193,14 @@ Namespace POCO
                         If saveDocumentAfterProcessing AndAlso documentToProcess.ShouldUpdate Then _
                             documentToProcess.SaveToDatabase()
                     Else
-                        If Me.Documents.Any() Then
-                            Dim previousDoc As Document = Me.Documents.Last()
+                        If Me.Documents.Any(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber)) Then
+                            Dim previousDoc As Document = Me.Documents.Last(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber))
 
                             If previousDoc.ShouldUpdate Then previousDoc.SaveToDatabase()
                         End If
 
                         Dim documentToUpdate As Document = New Document(documentNumber, Me.UserSettings, Me.ConnectionString, Me.ExistingCities, Me.ExistingSubdivisions)
+                        documentToUpdate.ShouldCreate = False
                         Me.Documents.Add(documentToUpdate)
 
                         documentToUpdate.ParseFieldValues(fieldValues, lineNumber, Me.IsValidating)
