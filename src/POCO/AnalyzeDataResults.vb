@@ -202,7 +202,7 @@ Namespace POCO
         Exit Sub
       End If
 
-      Dim fileName As String = $"{analyze_data_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+      Dim fileName As String = $"{analyze_data_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
       Dim text As StringBuilder = New StringBuilder()
       Dim fullPath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
       Dim hasInformationToWrite As Boolean
@@ -373,7 +373,7 @@ Namespace POCO
 
     Private Sub _WriteAnalyzeDataCriticalIssueResults(ByVal args As DataIntegrationWizardArgs, ByVal results As AnalyzeDataResults)
 
-      Dim fileName As String = $"{analyze_data_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+      Dim fileName As String = $"{analyze_data_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
       Dim fullPath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
       Dim text As StringBuilder = New StringBuilder()
       Dim hasInformationToWrite As Boolean
@@ -537,7 +537,7 @@ Namespace POCO
         Exit Sub
       End If
 
-      Dim fileName As String = $"{analyze_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+      Dim fileName As String = $"{analyze_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
       Dim text As StringBuilder = New StringBuilder()
       Dim fullPath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 

@@ -214,9 +214,7 @@ Namespace POCO
 
 
         Private Sub _WriteProcessDataSupportingRecordsAddedResults(args As DataIntegrationWizardArgs)
-            ' hh is the 12-hour clock with no AM/PM marker, so 01:30:00 and 13:30:00 on the same
-            ' day give the same stamp.
-            Dim dtAddedFileName As String = $"{process_data_added_supporting_records_file_name} {Me.StartTime.ToString("yyyyMMddhhmmss")}.txt"
+            Dim dtAddedFileName As String = $"{process_data_added_supporting_records_file_name} {Me.StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Dim dtAddedResultsFilePath As String = IO.Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, dtAddedFileName)
             Dim textToWrite As StringBuilder = New StringBuilder()
             Dim hasResults As Boolean

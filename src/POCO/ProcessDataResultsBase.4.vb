@@ -78,11 +78,11 @@ Namespace POCO
                 If Me.IsValidating Then
                     ' Validation and real runs differ only by file-name prefix, and the rest of
                     ' the name comes from StartTime.
-                    fileName = $"{validate_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    fileName = $"{validate_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     writtenTenseAction = "would be"
                     writtenTenseNegativeAction = "would not be"
                 Else
-                    fileName = $"{process_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    fileName = $"{process_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     writtenTenseAction = "were"
                     writtenTenseNegativeAction = "were not"
                 End If
@@ -149,11 +149,11 @@ Namespace POCO
                 Dim writtenTenseAction As String
                 Dim writtenTenseNegativeAction As String
                 If Me.IsValidating Then
-                    fileName = $"{validate_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    fileName = $"{validate_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     writtenTenseAction = "would be"
                     writtenTenseNegativeAction = "would not be"
                 Else
-                    fileName = $"{process_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    fileName = $"{process_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     writtenTenseAction = "were"
                     writtenTenseNegativeAction = "were not"
                 End If

@@ -18,9 +18,9 @@ Namespace POCO
             If IsValidating Then
                 ' The timestamp is 14 digits from StartTime. Validation and processing runs use
                 ' different prefixes, so their reports do not share a name.
-                fileName = String.Format("{0}_{1}.txt", validate_data_non_critical_issues_file_name, StartTime.ToString("yyyyMMddhhmmss"))
+                fileName = String.Format("{0}_{1}.txt", validate_data_non_critical_issues_file_name, StartTime.ToString("yyyyMMddHHmmss"))
             Else
-                fileName = String.Format("{0}_{1}.txt", process_data_non_critical_issues_file_name, StartTime.ToString("yyyyMMddhhmmss"))
+                fileName = String.Format("{0}_{1}.txt", process_data_non_critical_issues_file_name, StartTime.ToString("yyyyMMddHHmmss"))
             End If
 
             ' The report goes into the output folder from the user settings.

@@ -23,9 +23,9 @@ Partial Public Class ProcessDataResultsBase
         If Me.IsValidating Then
             ' The validation and processing reports use different base names, so a validation run
             ' does not share a file name with a processing run that has the same start time.
-            outputFileName = String.Format("{0}_{1}.txt", Me.validate_data_critical_issues_file_name, Me.StartTime.ToString("yyyyMMddhhmmss"))
+            outputFileName = String.Format("{0}_{1}.txt", Me.validate_data_critical_issues_file_name, Me.StartTime.ToString("yyyyMMddHHmmss"))
         Else
-            outputFileName = String.Format("{0}_{1}.txt", Me.process_data_critical_issues_file_name, Me.StartTime.ToString("yyyyMMddhhmmss"))
+            outputFileName = String.Format("{0}_{1}.txt", Me.process_data_critical_issues_file_name, Me.StartTime.ToString("yyyyMMddHHmmss"))
         End If
         ' If OutputFileFolder is empty, Path.Combine returns just the file name, and the report
         ' lands in the process's current directory.
