@@ -24,11 +24,11 @@ Namespace Controls
         End Sub
 
         ''' <summary>
-        ''' Lists the config file's connection strings that name a database; none is selected.
+        ''' Lists the config file's SQL Server connection strings that name a database; none is selected.
         ''' </summary>
         Public Sub LoadDatabases()
             ComboBoxDatabaseSelection.Items.Clear()
-            For Each setting As ConnectionStringSettings In ConfigurationManager.ConnectionStrings
+            For Each setting As ConnectionStringSettings In ConfigurationManager.ConnectionStrings.Cast(Of ConnectionStringSettings).Where(Function(c) c.ProviderName = "System.Data.SqlClient")
                 Dim builder As New SqlConnectionStringBuilder(setting.ConnectionString)
                 If Not String.IsNullOrWhiteSpace(builder.InitialCatalog) Then
                     ComboBoxDatabaseSelection.Items.Add(New DatabaseConnectionInfo With {.Name = setting.Name, .Server = builder.DataSource, .Database = builder.InitialCatalog, .ConnectionString = setting.ConnectionString})
