@@ -16,7 +16,7 @@ Namespace DevExpress.XtraGrid
         Inherits Control
         Implements ISupportInitialize
 
-        Friend ReadOnly Grid As New DataGridView With {
+        Friend ReadOnly Grid As New GridBox With {
             .Dock = DockStyle.Fill, .ReadOnly = True, .AutoGenerateColumns = False,
             .AllowUserToAddRows = False, .AllowUserToDeleteRows = False, .AllowUserToResizeRows = False,
             .MultiSelect = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect,
@@ -39,6 +39,7 @@ Namespace DevExpress.XtraGrid
             Set(view As BaseView)
                 _view = view
                 view.GridControl = Me
+                view.Reload()
             End Set
         End Property
 
@@ -58,6 +59,31 @@ Namespace DevExpress.XtraGrid
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             _view?.Reload()
+        End Sub
+    End Class
+
+    ' Mono's DataGridView rebinds, and moves its current cell, when its handle is made and when the
+    ' binding context changes (as when the form is first shown), even with no data bound: the cell
+    ' is put back.
+    Friend Class GridBox
+        Inherits DataGridView
+
+        Friend Rebinding As Boolean
+
+        Protected Overrides Sub OnHandleCreated(e As EventArgs)
+            KeepCell(Sub() MyBase.OnHandleCreated(e))
+        End Sub
+
+        Protected Overrides Sub OnBindingContextChanged(e As EventArgs)
+            KeepCell(Sub() MyBase.OnBindingContextChanged(e))
+        End Sub
+
+        Private Sub KeepCell(rebind As Action)
+            Dim cell = CurrentCellAddress
+            Rebinding = True
+            rebind()
+            If cell.Y >= 0 AndAlso cell.Y < RowCount AndAlso cell.X >= 0 AndAlso cell.X < ColumnCount Then CurrentCell = Rows(cell.Y).Cells(cell.X)
+            Rebinding = False
         End Sub
     End Class
 
@@ -206,7 +232,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Inherits BaseView
 
         Private Const InvalidRowHandle As Integer = Integer.MinValue
-        Private _grid As DataGridView
+        Private _grid As GridBox
         Private _list As IList
         Private _focused As Integer = InvalidRowHandle
         Private _syncing As Boolean
@@ -355,7 +381,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
 
         Private Sub CurrentCellMoved(sender As Object, e As EventArgs)
-            If Not _syncing AndAlso _grid.CurrentCell IsNot Nothing Then FocusRow(_grid.CurrentCell.RowIndex)
+            If Not _syncing AndAlso Not _grid.Rebinding AndAlso _grid.CurrentCell IsNot Nothing Then FocusRow(_grid.CurrentCell.RowIndex)
         End Sub
 
         Private Sub GridLostFocus(sender As Object, e As EventArgs)
