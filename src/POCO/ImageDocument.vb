@@ -246,7 +246,7 @@ Public Class ImageDocument
             'will indicate the position of the document and page number content
             'Counting starts with 0
             Dim PositionOfPageNumber As Integer = fileInfo.Name.Length - fileInfo.Name.Replace("-", String.Empty).Length
-            pageNumber = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split("-")(PositionOfPageNumber)
+            pageNumber = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split("-"c)(PositionOfPageNumber)
             documentNumber = fileInfo.Name.Substring(0, fileInfo.Name.Length - (pageNumber.Length + fileInfo.Extension.Length + 1))
         Else
             'Document numbers in DocuPro will contain '.' for the first option and '-' for the second option.
@@ -261,7 +261,7 @@ Public Class ImageDocument
             ' document is "AB.12". With one period or none, nothing is assigned, and both ByRef
             ' values keep what they held, including the previous file's document number.
             If NumberOfPeriods > 1 Then
-                pageNumber = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split(".")(NumberOfPeriods - 1)
+                pageNumber = fileInfo.Name.ToLower.Replace(fileInfo.Extension.ToLower, String.Empty).Split("."c)(NumberOfPeriods - 1)
                 documentNumber = fileInfo.Name.Substring(0, fileInfo.Name.Length - (pageNumber.Length + fileInfo.Extension.Length + 1))
             End If
         End If
