@@ -537,7 +537,7 @@ Namespace POCO
                 sb.AppendLine($"There were {ImagesWithInvalidFileNameFormats.Count.ToString("N0")} images with invalid filename formats:")
                 sb.AppendLine()
 
-                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r).ToList
+                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r.FilePath).ToList
                     sb.AppendLine($"{vbTab}File Name: {result.FileName}")
                     sb.AppendLine($"{vbTab}Path: {result.FilePath}")
                     sb.AppendLine()
@@ -694,7 +694,7 @@ Namespace POCO
                 sb.AppendLine($"There were {ImagesWithInvalidFileNameFormats.Count.ToString("N0")} images with invalid filename formats:")
                 sb.AppendLine()
 
-                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r).ToList
+                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r.FilePath).ToList
                     sb.AppendLine($"{vbTab}File Name: {result.FileName}")
                     sb.AppendLine($"{vbTab}Path: {result.FilePath}")
                     sb.AppendLine()
