@@ -377,11 +377,11 @@ Namespace POCO
                 If args.IsValidating Then
                     ' Validation and processing runs use different file names, and the summary and
                     ' critical-issue files share the StartTime stamp so a pair can be matched.
-                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "would be"
                     FailWord = "would not be"
                 Else
-                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "were"
                     FailWord = "were not"
                 End If
@@ -461,9 +461,9 @@ Namespace POCO
             Dim NewFileName As String
 
             If args.IsValidating Then
-                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
 
             Dim NewFilePath As String = System.IO.Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, NewFileName)
@@ -650,9 +650,9 @@ Namespace POCO
             Dim NewFileName As String
 
             If args.IsValidating Then
-                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
             Dim NewFilePath As String = System.IO.Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, NewFileName)
             Dim sb As New StringBuilder
@@ -802,11 +802,11 @@ Namespace POCO
                 Dim FailWord As String
 
                 If args.IsValidating Then
-                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "would be"
                     FailWord = "would not be"
                 Else
-                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "were"
                     FailWord = "were not"
                 End If

@@ -147,7 +147,7 @@ Namespace POCO
 
         Private Sub _WriteCriticalIssuesFile(processEndTime As Date, args As Args.DataIntegrationWizardArgs)
             Dim areThereCriticalIssues As Boolean
-            Dim fileName = String.Format("{0} {1}.txt", analyze_images_critical_issues_file_name, StartTime.ToString("yyyyMMddhhmmss"))
+            Dim fileName = String.Format("{0} {1}.txt", analyze_images_critical_issues_file_name, StartTime.ToString("yyyyMMddHHmmss"))
             Dim filePath = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
             Dim str As New Text.StringBuilder
@@ -266,7 +266,7 @@ Namespace POCO
         Private Sub _WriteSummaryResultsFile(processEndTime As Date, args As Args.DataIntegrationWizardArgs)
             ' Without settings there is no output folder, so the summary is skipped.
             If UserSettings IsNot Nothing Then
-                Dim fileName = String.Format("{0}_{1}.txt", analyze_images_summary_file_name, StartTime.ToString("yyyyMMddhhmmss"))
+                Dim fileName = String.Format("{0}_{1}.txt", analyze_images_summary_file_name, StartTime.ToString("yyyyMMddHHmmss"))
                 Dim filePath = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
                 Dim str As New Text.StringBuilder
