@@ -332,7 +332,7 @@ Namespace POCO
             Return documentNumber
         End Function
         ''' <summary>
-        ''' Tallies the file's extension, then opens it as a TIFF to sort it into single- or
+        ''' Tallies the file's extension, then opens a .tif file as a TIFF to sort it into single- or
         ''' multi-page. If anything throws, the file goes into InvalidTIFImages and
         ''' TifFilesOnDiskCount is not incremented, but its extension has already been counted in
         ''' FileTypes.
@@ -348,8 +348,9 @@ Namespace POCO
 
                     type.IntegerValue += 1
                 End If
-                ' Any file the TIFF decoder cannot read, including one that is not a TIFF at all,
-                ' throws here and lands in the catch below.
+                ' Other files are counted by extension only.
+                If Not fileInfo.Extension.ToLower.Contains("tif") Then Exit Sub
+                ' A .tif file the TIFF decoder cannot read throws here and lands in the catch below.
                 If _IsMultipageTiff(fileInfo.FullName) Then
                     Dim ior As New ImageFileException(fileInfo.Name, fileInfo.FullName)
                     MultiPageTiffFiles.Add(ior)
