@@ -25,7 +25,7 @@ Namespace POCO
             ConnectionString = dbConnectionString
         End Sub
 
-        Public Sub ProcessImage(fileInfo As FileInfo, ByRef saveAfterProcessing As Boolean, resourcePath As String)
+        Public Sub ProcessImage(fileInfo As FileInfo, ByRef isLastFile As Boolean, resourcePath As String)
             SetFileDetails(fileInfo)
             ' Contains("tif") on the lower-cased extension accepts both ".tif" and ".tiff" in any
             ' case.
@@ -51,23 +51,23 @@ Namespace POCO
                         currentDocument = New ImageDocument(DocumentNumber, UserSettings, ConnectionString)
                         Documents.Add(currentDocument)
                         currentDocument.ValidateImage(fileInfo, SourceFilesInSourceDirectory, DuplicateSourceFiles)
-                        ' When saveAfterProcessing is set, images are saved after every page
-                        ' rather than once the document is complete.
-                        If saveAfterProcessing AndAlso currentDocument.Images.Any(Function(i) i.ShouldAdd) Then
+                        ' No later file will start another document, so the last file saves its
+                        ' own.
+                        If isLastFile AndAlso currentDocument.Images.Any(Function(i) i.ShouldAdd) Then
                             currentDocument.SaveImages(resourcePath)
                         End If
                     Else
                         currentDocument.ValidateImage(fileInfo, SourceFilesInSourceDirectory, DuplicateSourceFiles)
-                        If saveAfterProcessing AndAlso currentDocument.Images.Any(Function(i) i.ShouldAdd) Then
+                        If isLastFile AndAlso currentDocument.Images.Any(Function(i) i.ShouldAdd) Then
                             currentDocument.SaveImages(resourcePath)
                         End If
 
                     End If
                 Else
-                    ' A TIFF with no document number is recorded as unmatched, and it also ends
-                    ' the previous document.
+                    ' A TIFF with no document number is recorded as unmatched. As the last file
+                    ' it saves the previous document; otherwise the next document saves it.
                     SourceFilesInSourceDirectory.Add(New StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
-                    If Documents.Count > 0 Then
+                    If isLastFile AndAlso Documents.Count > 0 Then
                         Dim previousDocument = Documents(Documents.Count - 1)
                         If previousDocument.Images.Any(Function(i) i.ShouldAdd) Then
                             previousDocument.SaveImages(resourcePath)
@@ -76,10 +76,10 @@ Namespace POCO
 
                 End If
             Else
-                ' Files that are not TIFF are recorded as unmatched and likewise end the previous
-                ' document.
+                ' Files that are not TIFF are recorded as unmatched and likewise save the
+                ' previous document only as the last file.
                 SourceFilesInSourceDirectory.Add(New StringValueComboBoxItem(fileInfo.FullName, fileInfo.Name))
-                If Documents.Count > 0 Then
+                If isLastFile AndAlso Documents.Count > 0 Then
                     Dim previousDocument = Documents(Documents.Count - 1)
                     If previousDocument.Images.Any(Function(i) i.ShouldAdd) Then
                         previousDocument.SaveImages(resourcePath)
