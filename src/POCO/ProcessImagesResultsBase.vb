@@ -332,7 +332,7 @@ Namespace POCO
             Return documentNumber
         End Function
         ''' <summary>
-        ''' Tallies the file's extension, then opens it as a TIFF to sort it into single- or
+        ''' Tallies the file's extension, then opens a .tif file as a TIFF to sort it into single- or
         ''' multi-page. If anything throws, the file goes into InvalidTIFImages and
         ''' TifFilesOnDiskCount is not incremented, but its extension has already been counted in
         ''' FileTypes.
@@ -348,8 +348,9 @@ Namespace POCO
 
                     type.IntegerValue += 1
                 End If
-                ' Any file the TIFF decoder cannot read, including one that is not a TIFF at all,
-                ' throws here and lands in the catch below.
+                ' Other files are counted by extension only.
+                If Not fileInfo.Extension.ToLower.Contains("tif") Then Exit Sub
+                ' A .tif file the TIFF decoder cannot read throws here and lands in the catch below.
                 If _IsMultipageTiff(fileInfo.FullName) Then
                     Dim ior As New ImageFileException(fileInfo.Name, fileInfo.FullName)
                     MultiPageTiffFiles.Add(ior)
@@ -377,11 +378,11 @@ Namespace POCO
                 If args.IsValidating Then
                     ' Validation and processing runs use different file names, and the summary and
                     ' critical-issue files share the StartTime stamp so a pair can be matched.
-                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "would be"
                     FailWord = "would not be"
                 Else
-                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "were"
                     FailWord = "were not"
                 End If
@@ -461,9 +462,9 @@ Namespace POCO
             Dim NewFileName As String
 
             If args.IsValidating Then
-                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
 
             Dim NewFilePath As String = System.IO.Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, NewFileName)
@@ -537,7 +538,7 @@ Namespace POCO
                 sb.AppendLine($"There were {ImagesWithInvalidFileNameFormats.Count.ToString("N0")} images with invalid filename formats:")
                 sb.AppendLine()
 
-                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r).ToList
+                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r.FilePath).ToList
                     sb.AppendLine($"{vbTab}File Name: {result.FileName}")
                     sb.AppendLine($"{vbTab}Path: {result.FilePath}")
                     sb.AppendLine()
@@ -650,9 +651,9 @@ Namespace POCO
             Dim NewFileName As String
 
             If args.IsValidating Then
-                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{validate_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                NewFileName = $"{process_images_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
             Dim NewFilePath As String = System.IO.Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, NewFileName)
             Dim sb As New StringBuilder
@@ -694,7 +695,7 @@ Namespace POCO
                 sb.AppendLine($"There were {ImagesWithInvalidFileNameFormats.Count.ToString("N0")} images with invalid filename formats:")
                 sb.AppendLine()
 
-                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r).ToList
+                For Each result In ImagesWithInvalidFileNameFormats.OrderBy(Function(r) r.FilePath).ToList
                     sb.AppendLine($"{vbTab}File Name: {result.FileName}")
                     sb.AppendLine($"{vbTab}Path: {result.FilePath}")
                     sb.AppendLine()
@@ -802,11 +803,11 @@ Namespace POCO
                 Dim FailWord As String
 
                 If args.IsValidating Then
-                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{validate_images_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "would be"
                     FailWord = "would not be"
                 Else
-                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                    NewFileName = $"{process_images_summary_file_name}_{Me.StartTime.ToString("yyyyMMddHHmmss")}.txt"
                     Succeedword = "were"
                     FailWord = "were not"
                 End If
