@@ -140,7 +140,7 @@ Public Class AnalyzeReceiptResults
 	Private Sub _WriteSummaryResults(args As Args.DataIntegrationWizardArgs)
 		If UserSettings Is Nothing Then Exit Sub
 
-		Dim fileName As String = $"{analyze_receipts_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+		Dim fileName As String = $"{analyze_receipts_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
 		Dim outputFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
 		Dim sb As New Text.StringBuilder
@@ -184,7 +184,7 @@ Public Class AnalyzeReceiptResults
 
 	Private Sub _WriteNonCriticalResults(args As Args.DataIntegrationWizardArgs)
 
-		Dim fileName As String = $"{analyze_receipts_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+		Dim fileName As String = $"{analyze_receipts_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
 		Dim outputFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
 		Dim sb As New Text.StringBuilder
@@ -267,7 +267,7 @@ Public Class AnalyzeReceiptResults
 
 	Private Sub _WriteCriticalResults(args As Args.DataIntegrationWizardArgs)
 
-		Dim fileName As String = $"{analyze_receipts_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+		Dim fileName As String = $"{analyze_receipts_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
 		Dim outputFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
 		Dim sb As New Text.StringBuilder

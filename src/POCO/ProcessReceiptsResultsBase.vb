@@ -159,11 +159,11 @@ Namespace POCO
                 ' All three report files use the same StartTime stamp, so the summary, critical
                 ' and non-critical files from one run share a suffix and sort together in the
                 ' output folder.
-                summaryFileName = $"{validate_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                summaryFileName = $"{validate_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                 shouldAddVerb = "would be"
                 shouldNotAddVerb = "would not be"
             Else
-                summaryFileName = $"{process_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                summaryFileName = $"{process_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                 shouldAddVerb = "was"
                 shouldNotAddVerb = "was not"
             End If
@@ -206,9 +206,9 @@ Namespace POCO
         Protected Sub WriteCriticalResults(args As DataIntegrationWizard.Args.DataIntegrationWizardArgs)
             Dim criticalIssuesFileName As String
             If args.IsValidating Then
-                criticalIssuesFileName = $"{validate_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                criticalIssuesFileName = $"{validate_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                criticalIssuesFileName = $"{process_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                criticalIssuesFileName = $"{process_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
             Dim selectedTargetFile = System.IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, criticalIssuesFileName)
             Dim sb As New Text.StringBuilder
@@ -317,9 +317,9 @@ Namespace POCO
         Protected Sub WriteNonCriticalResults(args As DataIntegrationWizard.Args.DataIntegrationWizardArgs)
             Dim nonCriticalIssuesFileName As String
             If args.IsValidating Then
-                nonCriticalIssuesFileName = $"{validate_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                nonCriticalIssuesFileName = $"{validate_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                nonCriticalIssuesFileName = $"{process_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                nonCriticalIssuesFileName = $"{process_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
             Dim selectedTargetFile = System.IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, nonCriticalIssuesFileName)
             Dim sb As New Text.StringBuilder
