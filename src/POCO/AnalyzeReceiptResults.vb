@@ -46,7 +46,7 @@ Public Class AnalyzeReceiptResults
 		End Get
 	End Property
 	''' <summary>
-	''' Holds the text of every non-blank line with the right field count that was not itself a
+	''' Holds the trimmed text of every non-blank line with the right field count that was not itself a
 	''' repeat. It is the lookup for duplicate detection. List.Contains scans the whole list, so
 	''' each check costs time in proportion to the lines kept so far.
 	''' </summary>
@@ -393,7 +393,7 @@ Public Class AnalyzeReceiptResults
 			End If
 			Return True
 		Else
-			Lines.Add(line)
+			Lines.Add(line.Trim)
 		End If
 
 		Return False
