@@ -98,8 +98,7 @@ Namespace POCO
 
         Public ReadOnly Property ReceiptsWithZeroAmountChargeTotal As List(Of Receipt)
             Get
-                ' A missing total (Nothing) is left out of this list. The non-critical report
-                ' selects Nothing and zero together, so its rows can outnumber this count.
+                ' A missing total (Nothing) is left out of this list.
                 Return Receipts.Where(Function(r) r.ChargeTotal IsNot Nothing AndAlso r.ChargeTotal = 0).ToList()
             End Get
         End Property
@@ -331,7 +330,7 @@ Namespace POCO
             If Receipts.Any(Function(r) r.ChargeTotal Is Nothing OrElse r.ChargeTotal = 0) Then
                 sb.AppendLine("*******************************************************************************")
                 sb.AppendLine()
-                sb.AppendLine($"There were {ReceiptsWithZeroAmountChargeTotal.Count.ToString("N0")} receipts with no charge total or a charge total of $0.00:")
+                sb.AppendLine($"There were {Receipts.Where(Function(r) r.ChargeTotal Is Nothing OrElse r.ChargeTotal = 0).Count.ToString("N0")} receipts with no charge total or a charge total of $0.00:")
                 sb.AppendLine()
                 ' Only the document number is printed, so this list is ordered by document number
                 ' rather than by line number.
