@@ -46,7 +46,7 @@ Public Class AnalyzeReceiptResults
 		End Get
 	End Property
 	''' <summary>
-	''' Holds the text of every non-blank line with the right field count that was not itself a
+	''' Holds the trimmed text of every non-blank line with the right field count that was not itself a
 	''' repeat. It is the lookup for duplicate detection. List.Contains scans the whole list, so
 	''' each check costs time in proportion to the lines kept so far.
 	''' </summary>
@@ -140,7 +140,7 @@ Public Class AnalyzeReceiptResults
 	Private Sub _WriteSummaryResults(args As Args.DataIntegrationWizardArgs)
 		If UserSettings Is Nothing Then Exit Sub
 
-		Dim fileName As String = $"{analyze_receipts_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+		Dim fileName As String = $"{analyze_receipts_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
 		Dim outputFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
 		Dim sb As New Text.StringBuilder
@@ -184,7 +184,7 @@ Public Class AnalyzeReceiptResults
 
 	Private Sub _WriteNonCriticalResults(args As Args.DataIntegrationWizardArgs)
 
-		Dim fileName As String = $"{analyze_receipts_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+		Dim fileName As String = $"{analyze_receipts_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
 		Dim outputFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
 		Dim sb As New Text.StringBuilder
@@ -267,7 +267,7 @@ Public Class AnalyzeReceiptResults
 
 	Private Sub _WriteCriticalResults(args As Args.DataIntegrationWizardArgs)
 
-		Dim fileName As String = $"{analyze_receipts_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+		Dim fileName As String = $"{analyze_receipts_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
 		Dim outputFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
 
 		Dim sb As New Text.StringBuilder
@@ -393,7 +393,7 @@ Public Class AnalyzeReceiptResults
 			End If
 			Return True
 		Else
-			Lines.Add(line)
+			Lines.Add(line.Trim)
 		End If
 
 		Return False

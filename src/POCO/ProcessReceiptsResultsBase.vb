@@ -98,8 +98,7 @@ Namespace POCO
 
         Public ReadOnly Property ReceiptsWithZeroAmountChargeTotal As List(Of Receipt)
             Get
-                ' A missing total (Nothing) is left out of this list. The non-critical report
-                ' selects Nothing and zero together, so its rows can outnumber this count.
+                ' A missing total (Nothing) is left out of this list.
                 Return Receipts.Where(Function(r) r.ChargeTotal IsNot Nothing AndAlso r.ChargeTotal = 0).ToList()
             End Get
         End Property
@@ -159,11 +158,11 @@ Namespace POCO
                 ' All three report files use the same StartTime stamp, so the summary, critical
                 ' and non-critical files from one run share a suffix and sort together in the
                 ' output folder.
-                summaryFileName = $"{validate_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                summaryFileName = $"{validate_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                 shouldAddVerb = "would be"
                 shouldNotAddVerb = "would not be"
             Else
-                summaryFileName = $"{process_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                summaryFileName = $"{process_receipt_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
                 shouldAddVerb = "was"
                 shouldNotAddVerb = "was not"
             End If
@@ -206,9 +205,9 @@ Namespace POCO
         Protected Sub WriteCriticalResults(args As DataIntegrationWizard.Args.DataIntegrationWizardArgs)
             Dim criticalIssuesFileName As String
             If args.IsValidating Then
-                criticalIssuesFileName = $"{validate_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                criticalIssuesFileName = $"{validate_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                criticalIssuesFileName = $"{process_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                criticalIssuesFileName = $"{process_receipt_data_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
             Dim selectedTargetFile = System.IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, criticalIssuesFileName)
             Dim sb As New Text.StringBuilder
@@ -317,9 +316,9 @@ Namespace POCO
         Protected Sub WriteNonCriticalResults(args As DataIntegrationWizard.Args.DataIntegrationWizardArgs)
             Dim nonCriticalIssuesFileName As String
             If args.IsValidating Then
-                nonCriticalIssuesFileName = $"{validate_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                nonCriticalIssuesFileName = $"{validate_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Else
-                nonCriticalIssuesFileName = $"{process_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+                nonCriticalIssuesFileName = $"{process_receipt_data_non_critical_issues_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             End If
             Dim selectedTargetFile = System.IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, nonCriticalIssuesFileName)
             Dim sb As New Text.StringBuilder
@@ -331,7 +330,7 @@ Namespace POCO
             If Receipts.Any(Function(r) r.ChargeTotal Is Nothing OrElse r.ChargeTotal = 0) Then
                 sb.AppendLine("*******************************************************************************")
                 sb.AppendLine()
-                sb.AppendLine($"There were {ReceiptsWithZeroAmountChargeTotal.Count.ToString("N0")} receipts with no charge total or a charge total of $0.00:")
+                sb.AppendLine($"There were {Receipts.Where(Function(r) r.ChargeTotal Is Nothing OrElse r.ChargeTotal = 0).Count.ToString("N0")} receipts with no charge total or a charge total of $0.00:")
                 sb.AppendLine()
                 ' Only the document number is printed, so this list is ordered by document number
                 ' rather than by line number.
