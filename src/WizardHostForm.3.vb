@@ -89,8 +89,7 @@ Partial Public Class WizardHostForm
 
             Select Case PersistedData.Step2Choice
                 Case Enums.DataIntegrationWizardStep2Choice.CreateNew,
-                     Enums.DataIntegrationWizardStep2Choice.UpdateIndexingOnExisting,
-                     Enums.DataIntegrationWizardStep2Choice.Analysis
+                     Enums.DataIntegrationWizardStep2Choice.UpdateIndexingOnExisting
                     'This will be revisited depending on whether or not
                     'indexing is the case.
                     If PersistedData.Step1Choice <> Enums.DataIntegrationWizardStep1Choice.InstrumentImport AndAlso

@@ -178,9 +178,10 @@ Namespace DevExpress.XtraWizard
 
         Private Const HeaderHeight As Integer = 70
         Private Const BarHeight As Integer = 46
+        Private Const ExteriorBandWidth As Integer = 185
         Private ReadOnly _header As New Panel With {.BackColor = SystemColors.Window}
-        Private ReadOnly _title As New Label With {.Location = New Point(16, 12), .AutoSize = True}
-        Private ReadOnly _description As New Label With {.Location = New Point(28, 36), .AutoEllipsis = True}
+        Private ReadOnly _title As New Label With {.Location = New Point(16, 12), .AutoSize = True, .UseMnemonic = False}
+        Private ReadOnly _description As New Label With {.Location = New Point(28, 36), .AutoEllipsis = True, .UseMnemonic = False}
         Private ReadOnly _bar As New Panel
         Private ReadOnly _back As New Button With {.Text = "< &Back"}
         Private ReadOnly _next As New Button With {.Text = "&Next >"}
@@ -260,8 +261,11 @@ Namespace DevExpress.XtraWizard
             _header.SetBounds(0, 0, Width, HeaderHeight)
             _description.SetBounds(28, 36, Math.Max(0, Width - 44), HeaderHeight - 40)
             _bar.SetBounds(0, Height - BarHeight, Width, BarHeight)
+            ' Welcome and completion pages leave a band on the left, as the real ones do for their
+            ' picture, so their controls keep the width they were designed with.
             For Each page In Pages
-                page.SetBounds(16, HeaderHeight + 10, Math.Max(0, Width - 32), Math.Max(0, Height - HeaderHeight - BarHeight - 18))
+                Dim band = If(TypeOf page Is WizardPage, 0, ExteriorBandWidth)
+                page.SetBounds(16 + band, HeaderHeight + 10, Math.Max(0, Width - 32 - band), Math.Max(0, Height - HeaderHeight - BarHeight - 18))
             Next
             UpdateButtons()
         End Sub
