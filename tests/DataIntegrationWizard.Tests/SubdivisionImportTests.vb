@@ -43,11 +43,13 @@ Public Class SubdivisionImportTests
     <Fact>
     Public Sub Analyze_ReportsDuplicateMissingAndOverlongValuesInTheDocx()
         Dim wizardSettings = Settings(store.WriteFile("subs.csv",
-            "Name,Code,Description",
-            "Maple Ridge,MR,Lots by the river",
-            "Maple Ridge,MR2,Second listing",
-            ",NN,No name here",
-            "Pine View,PV," & New String("x"c, 300)))
+            "Name,Code,Description,Unused",
+            "Maple Ridge,MR,Lots by the river,a",
+            "Maple Ridge,MR2,Second listing,b",
+            ",NN,No name here,c",
+            "Pine View,PV," & New String("x"c, 300) & ",d"))
+        ' A mapping loaded from a file gives an unmapped column an empty field (Field 0).
+        wizardSettings.MappedFieldSettings.MappedFields.Add(New DataIntegrationWizardMappedField("Unused") With {.FieldIndex = 3, .MappedMelriBexField = New DocuPro.Common.POCO.MelriBexField()})
         Call New SubdivisionImporter().AnalyzeImportFile(wizardSettings.SharedSettingsPage1.DataFile, wizardSettings.SharedSettingsPage1.OutputFileFolder, "Subdivisions", "Subdivision", store.ConnectionString, wizardSettings, New List(Of String) From {"Name"}, Rules(), worker)
 
         Dim text = DocxText(wizardSettings.SharedSettingsPage1.OutputFileFolder, "Analyze")
