@@ -117,6 +117,13 @@ Partial Public Class WizardHostForm
                 CheckBoxFileHasHeaders.Checked = True
         End Select
 
+        ' Receipts look their documents up in the chosen department, and take the chosen
+        ' instrument when no instrument column is mapped.
+        If PersistedData.Step1Choice = Enums.DataIntegrationWizardStep1Choice.CreateReceipsFromDocuments Then
+            ComboBoxDepartmentSelection.Enabled = True
+            ComboBoxInstrument.Enabled = True
+        End If
+
         ' Analysis only reads and reports, so indexing defaults and mapping options are turned
         ' off. Database settings stay enabled unless the run is images-only.
         If PersistedData.Step2Choice = Enums.DataIntegrationWizardStep2Choice.Analysis Then

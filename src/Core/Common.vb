@@ -28,7 +28,7 @@ Namespace Core
             text.AppendLine($"Output Folder: {page1.OutputFileFolder}")
             If Not String.IsNullOrWhiteSpace(page1.DepartmentName) Then text.AppendLine($"Department: {page1.DepartmentName}")
             If Not String.IsNullOrWhiteSpace(page1.InstrumentName) Then text.AppendLine($"Default Instrument: {page1.InstrumentName}")
-            If page1.DefaultRecordDate.HasValue Then text.AppendLine($"Default Record Date: {page1.DefaultRecordDate.Value:d} {page1.DefaultRecordTime:t}")
+            If page1.DefaultRecordDate.HasValue AndAlso page1.DefaultRecordDate.Value <> Date.MinValue Then text.AppendLine($"Default Record Date: {page1.DefaultRecordDate.Value:d} {page1.DefaultRecordTime:t}")
             text.AppendLine($"Mapped Fields: {settings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing).Count()}")
             If includeRunTimes Then
                 text.AppendLine($"Started: {startTime}")
