@@ -204,6 +204,7 @@ Partial Public Class WizardHostForm
                 .MaxLength = selectedField.MaxLength,
                 .TableName = selectedField.TableName,
                 .MelriBexFieldName = selectedField.MelriBexFieldName,
+                .FieldName = selectedField.FieldName,
                 .PropertyFieldName = selectedField.PropertyFieldName,
                 .AllowMappingFromMultipleSourceFields = selectedField.AllowMappingFromMultipleSourceFields
             }
@@ -390,6 +391,7 @@ Partial Public Class WizardHostForm
                 .MaxLength = mappedField.MappedMelriBexField.MaxLength,
                 .TableName = mappedField.MappedMelriBexField.TableName,
                 .MelriBexFieldName = mappedField.MappedMelriBexField.MelriBexFieldName,
+                .FieldName = mappedField.MappedMelriBexField.FieldName,
                 .PropertyFieldName = mappedField.MappedMelriBexField.PropertyFieldName
             })
             GridControlMelriBexFields.DataSource = melriBexFields.OrderBy(Function(item) item.FieldName).ToList()
