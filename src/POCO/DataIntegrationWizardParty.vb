@@ -29,11 +29,11 @@ Namespace POCO
             LineNumber = currentLineNumber
             ' Party type 1 reads the first set of field codes and any other type reads the second
             ' set.
-            Dim street1Field = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 901, 904))).SingleOrDefault()
-            Dim street2Field = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 902, 905))).SingleOrDefault()
-            Dim cityField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 907, 910))).SingleOrDefault()
-            Dim stateField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 908, 911))).SingleOrDefault()
-            Dim zipField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 909, 912))).SingleOrDefault()
+            Dim street1Field = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 901, 904))).SingleOrDefault()
+            Dim street2Field = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 902, 905))).SingleOrDefault()
+            Dim cityField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 907, 910))).SingleOrDefault()
+            Dim stateField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 908, 911))).SingleOrDefault()
+            Dim zipField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = (If(Party.PartyType = 1, 909, 912))).SingleOrDefault()
 
             ' An unmapped part becomes an empty string. A mapped FieldIndex must be within
             ' lineParts.

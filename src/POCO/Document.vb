@@ -171,9 +171,8 @@ Public Class Document
     ''' checked by its column data type. Every mapped FieldIndex must lie inside lineParts.
     ''' </summary>
     Public Sub AnalyzeFieldValues(lineParts As String(), lineNumber As Integer)
-        ' For a field with no MelriBex mapping, ?. yields Nothing, which Where treats as False,
-        ' so that field is skipped.
-        For Each mappedField In UserSettings.MappedFieldSettings.MappedFields.Where(Function(item) item.MappedMelriBexField?.Field <> DataIntegrationWizardMelriBexFields.None)
+        ' Fields with no MelriBex mapping, or the empty placeholder (None), are skipped.
+        For Each mappedField In UserSettings.MappedFieldSettings.MappedFields.Where(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.None)
             Dim fieldValue = lineParts(mappedField.FieldIndex).Trim
             If Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField?.DataType IsNot Nothing Then
                 ' "nvarchar" also contains "varchar", so both types take the string check, and
@@ -565,7 +564,7 @@ Public Class Document
                 'Get the PT55 code indicator and if mapped, set the PT55 record accordingly
                 '-------------------------------------------------------------------------------
             Case Not String.IsNullOrWhiteSpace(fieldValue) AndAlso mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.PT55
-                Dim pt55IndicatorField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.PT55).SingleOrDefault
+                Dim pt55IndicatorField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.PT55).SingleOrDefault
                 Dim pt55Indicator As Boolean
                 If pt55IndicatorField IsNot Nothing Then
                     If lineParts(pt55IndicatorField.FieldIndex).TryParseBoolean(pt55Indicator) Then
@@ -1351,7 +1350,7 @@ Public Class Document
                     ' Only the first grantor value on a row creates the party. The name is read
                     ' again from that column and trimmed.
                     If _newGrantor Is Nothing Then
-                        Dim grantorField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Grantor).SingleOrDefault
+                        Dim grantorField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Grantor).SingleOrDefault
                         If grantorField IsNot Nothing Then
                             Dim grantorName = lineParts(grantorField.FieldIndex).Trim
                             If Not String.IsNullOrWhiteSpace(grantorName) Then
@@ -1372,7 +1371,7 @@ Public Class Document
                     'NEW GRANTEE OBJECT...
                 ElseIf mappedField.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Grantee Then
                     If _newGrantee Is Nothing Then
-                        Dim granteeField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Grantee).SingleOrDefault
+                        Dim granteeField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.Grantee).SingleOrDefault
                         If granteeField IsNot Nothing Then
                             Dim granteeName = lineParts(granteeField.FieldIndex).Trim
                             If Not String.IsNullOrWhiteSpace(granteeName) Then
@@ -1549,7 +1548,7 @@ Public Class Document
         ElseIf mappedField.MappedMelriBexField.TableName.Equals("pt55", StringComparison.OrdinalIgnoreCase) Then
             'Get the PT55 code indicator and if mapped, set the PT55 record accordingly
             '-------------------------------------------------------------------------------
-            Dim pt55IndicatorField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.PT55).SingleOrDefault
+            Dim pt55IndicatorField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DataIntegrationWizardMelriBexFields.PT55).SingleOrDefault
             Dim pt55Indicator As Boolean
             If pt55IndicatorField IsNot Nothing Then
                 If lineParts(pt55IndicatorField.FieldIndex).TryParseBoolean(pt55Indicator) Then

@@ -28,12 +28,12 @@ Namespace POCO
             UserSettings = wizardSettings
             ' SingleOrDefault throws if the same target field is mapped to more than one column,
             ' so each of these fields may be mapped at most once.
-            Dim documentNumberField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.DocNumber)
-            Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentName)
+            Dim documentNumberField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.DocNumber)
+            Dim instrumentNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentName)
 
-            Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode)
+            Dim instrumentCodeField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode)
 
-            Dim customerNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.CustomerName)
+            Dim customerNameField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField?.Field = Enums.DataIntegrationWizardMelriBexFields.CustomerName)
 
             ' The document number column is required: unlike the optional fields below, it has no
             ' -1 fallback, so an unmapped document number fails here.

@@ -7,13 +7,15 @@ Public Class DataOnlyJobTests
     Private ReadOnly store As New TestStore()
 
     Private Function Settings(dataFile As String) As DataIntegrationWizardSettings
-        Return Mapping.DataSettings(store, dataFile,
+        Settings = Mapping.DataSettings(store, dataFile,
             (DataIntegrationWizardMelriBexFields.DocNumber, "Documents", "DocumentNumber"),
             (DataIntegrationWizardMelriBexFields.InstrumentName, "Instruments", "Name"),
             (DataIntegrationWizardMelriBexFields.RecordDate, "Documents", "DateRecorded"),
             (DataIntegrationWizardMelriBexFields.Grantor, "Parties", "PartyName"),
             (DataIntegrationWizardMelriBexFields.Grantee, "Parties", "PartyName"),
             (DataIntegrationWizardMelriBexFields.Lot, "Legals", "Lot"))
+        ' A column left unmapped on the mapping page.
+        Settings.MappedFieldSettings.MappedFields.Add(New DataIntegrationWizardMappedField("Comment") With {.FieldIndex = 6})
     End Function
 
     ''' <summary>Feeds the data file to the results class as WizardHostForm._AnalyzeDataFile does.</summary>
@@ -26,6 +28,9 @@ Public Class DataOnlyJobTests
             "D101,Deed,not a date,BROWN ANN,GREEN TOM,3",
             "D102,Deed,01/05/2024")
         Dim wizardSettings = Settings(dataFile)
+        ' The analysis page leaves the record date and instrument unset.
+        wizardSettings.SharedSettingsPage1.DefaultRecordDate = Nothing
+        wizardSettings.Step2Choice = DataIntegrationWizardStep2Choice.Analysis
         Dim results As New AnalyzeDataResults(store.ConnectionString, wizardSettings)
         Dim lineNumber = 1
         For Each line In File.ReadLines(dataFile)
