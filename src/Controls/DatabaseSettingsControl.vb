@@ -24,7 +24,8 @@ Namespace Controls
         End Sub
 
         ''' <summary>
-        ''' Lists the config file's SQL Server connection strings that name a database; none is selected.
+        ''' Lists the config file's SQL Server connection strings that name a database. When there is
+        ''' only one, it is chosen, as the pages that disable this list (image analysis) still need one.
         ''' </summary>
         Public Sub LoadDatabases()
             ComboBoxDatabaseSelection.Items.Clear()
@@ -34,6 +35,7 @@ Namespace Controls
                     ComboBoxDatabaseSelection.Items.Add(New DatabaseConnectionInfo With {.Name = setting.Name, .Server = builder.DataSource, .Database = builder.InitialCatalog, .ConnectionString = setting.ConnectionString})
                 End If
             Next
+            If ComboBoxDatabaseSelection.Items.Count = 1 Then ComboBoxDatabaseSelection.SelectedIndex = 0
         End Sub
 
         Private Sub ComboBoxDatabaseSelection_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxDatabaseSelection.SelectedIndexChanged
