@@ -885,7 +885,7 @@ Public Class Document
         'Add default notes to doc notes if document notes field is blank and
         'default notes contain a value...
         '--------------------------------------------------------------------------------------------
-        If Not _line1Processed AndAlso String.IsNullOrWhiteSpace(DocumentEntity.Notes) AndAlso Not String.IsNullOrWhiteSpace(UserSettings.SharedSettingsPage1.Notes) Then
+        If String.IsNullOrWhiteSpace(DocumentEntity.Notes) AndAlso Not String.IsNullOrWhiteSpace(UserSettings.SharedSettingsPage1.Notes) Then
             DocumentEntity.Notes = UserSettings.SharedSettingsPage1.Notes
         End If
 

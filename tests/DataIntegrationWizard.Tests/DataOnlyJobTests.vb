@@ -106,11 +106,13 @@ Public Class DataOnlyJobTests
     Public Sub ProcessCreateNew_SavesEachDocumentWithItsPartiesAndLegals()
         Dim wizardSettings = Settings(CreateFile())
         wizardSettings.Step2Choice = DataIntegrationWizardStep2Choice.CreateNew
+        wizardSettings.SharedSettingsPage1.Notes = "LOADED BY WIZARD"
         Process(wizardSettings)
 
         Dim documents As New DocumentService(store.ConnectionString)
         Dim d200 = documents.GetDocument("D200", 1)
         Assert.Equal(#1/5/2024#, d200.DateRecorded.Value.Date)
+        Assert.Equal("LOADED BY WIZARD", d200.Notes)
         Assert.True(documents.DoesDocumentExist("D201", 1))
         Assert.NotEmpty(Mapping.Report(wizardSettings, "Process Data - Summary"))
     End Sub
