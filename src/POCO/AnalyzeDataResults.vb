@@ -32,7 +32,7 @@ Namespace POCO
     Public Property Documents As New List(Of Document)
 
     ''' <summary>
-    ''' Text of each line that passed the checks and was not a duplicate. It is the lookup set for
+    ''' Trimmed text of each line that passed the checks and was not a duplicate. It is the lookup set for
     ''' duplicate detection.
     ''' </summary>
     Public Property Lines As New List(Of String)
@@ -602,7 +602,7 @@ Namespace POCO
 
       Else
 
-        Lines.Add(line)
+        Lines.Add(line.Trim)
 
       End If
 

@@ -20,10 +20,11 @@ Public Class DataOnlyJobTests
 
     ''' <summary>Feeds the data file to the results class as WizardHostForm._AnalyzeDataFile does.</summary>
     <Fact>
-    Public Sub AnalyzeData_ReportsMissingDocumentNumbersBadDatesAndFieldCounts()
+    Public Sub AnalyzeData_ReportsMissingNumbersBadDatesDuplicatesAndFieldCounts()
         Dim dataFile = store.WriteFile("analyze.csv",
             "Number,Instrument,Recorded,Grantor,Grantee,Lot",
             "D100,Deed,01/05/2024,SMITH JOHN,DOE JANE,1",
+            "D100,Deed,01/05/2024,SMITH JOHN,DOE JANE,1 ",
             ",Deed,01/05/2024,SMITH JOHN,DOE JANE,2",
             "D101,Deed,not a date,BROWN ANN,GREEN TOM,3",
             "D102,Deed,01/05/2024")
@@ -42,6 +43,7 @@ Public Class DataOnlyJobTests
 
         Dim summary = Mapping.Report(wizardSettings, "Analyze Data - Summary")
         Assert.Contains("Number of lines without Document Numbers: 1", summary)
+        Assert.Contains("Number of lines duplicated: 1", summary)
         Dim critical = Mapping.Report(wizardSettings, "Analyze Data - Critical Issues")
         Assert.Contains("not a date", critical)
         Assert.Contains("D102", critical)
