@@ -602,6 +602,10 @@ Partial Public Class WizardHostForm
                         melriBexFieldInstance.Field <> 38 AndAlso
                         melriBexFieldInstance.Field <> 409 AndAlso
                         melriBexFieldInstance.Field <> 310 AndAlso
+                        melriBexFieldInstance.Field <> 1500 AndAlso
+                        melriBexFieldInstance.Field <> 1501 AndAlso
+                        melriBexFieldInstance.Field <> 1502 AndAlso
+                        melriBexFieldInstance.Field <> 1503 AndAlso
                         melriBexFieldInstance.Field <> 903) AndAlso
                         Not melriBexFieldInstance.Field = 906 Then
 

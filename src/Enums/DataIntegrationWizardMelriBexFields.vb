@@ -528,7 +528,7 @@ Namespace Enums
 
         ''' <summary>
         ''' Fields that Document gives special processing (quotes and commas kept, leading zeros
-        ''' removed, "0" read as blank).
+        ''' removed, "0" read as blank). They have no table, so the mapping page does not offer them.
         ''' </summary>
         <Description("Legal: Map Name")>
         MapName = 1500
