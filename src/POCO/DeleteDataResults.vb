@@ -35,7 +35,7 @@ Namespace POCO
         ''' </summary>
         Public Sub ProcessDataFileLine(dataFileLine As String, lineNumber As Integer, onFinalLine As Boolean)
             If String.IsNullOrWhiteSpace(dataFileLine) Then Exit Sub
-            Dim fieldValues() As String = dataFileLine.Split(CChar(If(String.Equals(UserSettings.SharedSettingsPage1.DataFileDelimiter, "vbtab", StringComparison.OrdinalIgnoreCase), vbTab, UserSettings.SharedSettingsPage1.DataFileDelimiter)))
+            Dim fieldValues() As String = Helpers.ImportHelpers.SplitDelimitedLine(dataFileLine, UserSettings.SharedSettingsPage1.DataFileDelimiter)
             Dim documentNumber As String = If(fieldValues.Length > DocumentNumberFieldIndex, fieldValues(DocumentNumberFieldIndex).Trim(), String.Empty)
 
             If String.IsNullOrWhiteSpace(documentNumber) Then

@@ -35,7 +35,7 @@ Namespace POCO
         Private Function _ValidateLine(dataFileLine As String, lineNumber As Integer) As Receipt
             If String.IsNullOrWhiteSpace(dataFileLine) Then Return Nothing
 
-            Dim fields As String() = dataFileLine.Split(CChar(If(UserSettings.SharedSettingsPage1.DataFileDelimiter.Equals("vbtab", StringComparison.OrdinalIgnoreCase), vbTab, UserSettings.SharedSettingsPage1.DataFileDelimiter)))
+            Dim fields As String() = Helpers.ImportHelpers.SplitDelimitedLine(dataFileLine, UserSettings.SharedSettingsPage1.DataFileDelimiter)
             If fields.Length <> ExpectedFieldCount Then
                 Dim badLine As New LineWithIncorrectFieldCount() With {.LineNumber = lineNumber, .LineText = dataFileLine, .ExpectedFieldCount = ExpectedFieldCount, .ActualFieldCount = fields.Length}
                 If fields.Length > ExpectedFieldCount Then LinesWithExtraFields.Add(badLine) Else LinesWithMissingFields.Add(badLine)
