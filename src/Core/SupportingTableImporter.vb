@@ -674,7 +674,7 @@ Namespace Core
                 If worker.CancellationPending Then
                     result.Summary.RecordCountInFile = recordCount
                     result.Summary.RecordCountAdded = addedCount
-                    result.Summary.RecordCountNotAdded = recordsWithCriticalIssues.Count
+                    result.Summary.RecordCountNotAdded = recordsWithoutAdd.Count
                     Return result
                 End If
 
