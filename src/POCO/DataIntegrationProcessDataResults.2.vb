@@ -53,7 +53,7 @@ Partial Public Class DataIntegrationProcessDataResults
 
     Public ReadOnly Property DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex As List(Of DataIntegrationWizardDocument)
         Get
-            Return Documents.Where(Function(d) d IsNot Nothing AndAlso d.Instrument IsNot Nothing AndAlso Not d.Instrument.MappedInstrumentNameExistsInMelriBex).ToList.DistinctBy(Function(d) New With {d.Instrument.LineNumber}).ToList
+            Return Documents.Where(Function(d) d IsNot Nothing AndAlso d.Instrument IsNot Nothing AndAlso Not d.Instrument.MappedInstrumentNameExistsInMelriBex).ToList.DistinctBy(Function(d) New With {Key d.Instrument.LineNumber}).ToList
         End Get
     End Property
 
