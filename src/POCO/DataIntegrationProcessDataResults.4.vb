@@ -122,14 +122,14 @@ Partial Public Class DataIntegrationProcessDataResults
       If Not existingDocument Is Nothing Then
         'update the existing document
         existingDocument.ParseFieldValues(fieldValues, lineNumber)
-        If saveDocumentAfterProcessing AndAlso existingDocument.ShouldCreate Then existingDocument.SaveToDatabase()
+        If existingDocument.ShouldCreate AndAlso (saveDocumentAfterProcessing OrElse existingDocument IsNot Me.Documents.Where(Function(d) d.Fields.ContainsKey(0)).LastOrDefault) Then existingDocument.SaveToDatabase()
       Else
         ' Starting a new document number saves the previous document if it should be created,
         ' whatever saveDocumentAfterProcessing is. The last document in the file is only saved by
         ' this method through the save at the end of the line.
         If Me.Documents.Any Then
-          Dim lastDoc As DataIntegrationWizardDocument = Me.Documents(Me.Documents.Count - 1)
-          If lastDoc.ShouldCreate Then lastDoc.SaveToDatabase()
+          Dim lastDoc As DataIntegrationWizardDocument = Me.Documents.Where(Function(d) d.Fields.ContainsKey(0)).LastOrDefault
+          If lastDoc IsNot Nothing AndAlso lastDoc.ShouldCreate Then lastDoc.SaveToDatabase()
         End If
         ' The same ExistingCities and ExistingSubdivisions list instances are passed to every new
         ' document.
@@ -167,7 +167,7 @@ Partial Public Class DataIntegrationProcessDataResults
     _WriteProcessDataSupportingRecordsAddedResults(args, results)
   End Sub
   Private Sub _WriteProcessDataSupportingRecordsAddedResults(ByVal args As DataIntegrationWizardDataArgs, ByVal results As DataIntegrationProcessDataResults)
-    Dim fileName As String = $"{process_data_added_supporting_records_file_name} {Me.StartTime.ToString("yyyyMMddhhmmss")}.txt"
+    Dim fileName As String = $"{process_data_added_supporting_records_file_name} {Me.StartTime.ToString("yyyyMMddHHmmss")}.txt"
     Dim filePathAndName As String = Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, fileName)
     Dim str As New StringBuilder
     Dim didAddSomethingToFile As Boolean

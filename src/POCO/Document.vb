@@ -195,8 +195,9 @@ Public Class Document
     Public Sub ValidateFieldValuesForCreate(lineParts As String(), lineNumber As Integer, ByRef alreadyProcessedDocuments As List(Of String))
         If ShouldCreate Then
             'If using CREATE NEW mode... determine whether document already exists
+            '(on its first line only: a later line may find the document that this run saved)
             '--------------------------------------------------------------------------------------
-            _CheckIfDocumentExistsInMelriBex()
+            If Not _line1Processed Then _CheckIfDocumentExistsInMelriBex()
 
             'If document exists, record down to skip when saving at the end
             '--------------------------------------------------------------------------------------

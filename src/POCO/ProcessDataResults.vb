@@ -132,11 +132,12 @@ Namespace POCO
                     If documentToProcess IsNot Nothing Then
 
                         ' Later lines with the same number are parsed into the same Document, so
-                        ' one document can span several lines. With saveDocumentAfterProcessing
-                        ' set, the document is saved again after each line.
+                        ' one document can span several lines. It is saved again after the line
+                        ' when saveDocumentAfterProcessing is set or another document has started
+                        ' since, as no new number will save it.
                         documentToProcess.ParseFieldValues(fieldValues, lineNumber, Me.IsValidating)
                         documentToProcess.ValidateFieldValuesForCreate(fieldValues, lineNumber, existingDocNumbers)
-                        If saveDocumentAfterProcessing AndAlso documentToProcess.ShouldCreate Then _
+                        If documentToProcess.ShouldCreate AndAlso (saveDocumentAfterProcessing OrElse documentToProcess IsNot Me.Documents.Last(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber))) Then _
                             documentToProcess.SaveToDatabase()
                     Else
                         ' This save runs whether or not saveDocumentAfterProcessing is set. A
@@ -190,7 +191,7 @@ Namespace POCO
                     If documentToProcess IsNot Nothing Then
                         documentToProcess.ParseFieldValues(fieldValues, lineNumber, Me.IsValidating)
                         documentToProcess.ValidateFieldValuesForUpdate(fieldValues, lineNumber, existingDocNumbers)
-                        If saveDocumentAfterProcessing AndAlso documentToProcess.ShouldUpdate Then _
+                        If documentToProcess.ShouldUpdate AndAlso (saveDocumentAfterProcessing OrElse documentToProcess IsNot Me.Documents.Last(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber))) Then _
                             documentToProcess.SaveToDatabase()
                     Else
                         If Me.Documents.Any(Function(d) Not String.IsNullOrWhiteSpace(d.DocumentNumber)) Then

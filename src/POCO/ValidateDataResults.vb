@@ -110,6 +110,9 @@ Namespace POCO
                     ' This is set only when the Document is first created. Later lines with the
                     ' same number do not reset it.
                     doc.ShouldUpdate = False
+                ElseIf doc.DocumentEntity Is Nothing Then
+                    ' A later number has cleaned this document up, and it is not parsed again.
+                    Exit Sub
                 End If
 
                 doc.ParseFieldValues(lineParts, lineNumber, IsValidating)
@@ -122,8 +125,7 @@ Namespace POCO
             'cleanup the previous document's typelists...
             If Documents.Any() Then
                 ' Only the most recently added Document is cleaned up, and it may be a
-                ' blank-number placeholder. A later line for an earlier number is added to a
-                ' Document that has already been cleaned up.
+                ' blank-number placeholder. A later line for an earlier number is passed over.
                 Dim previous_doc = Documents(Documents.Count - 1)
                 If previous_doc IsNot Nothing Then
                     previous_doc.CleanUp() 'do not re-parse on ValidateMode...
@@ -165,6 +167,9 @@ Namespace POCO
                     ' OR NOT, this way we can NOT include fields on the UPDATE.....
                     doc = _CleanupPreviousDocumentAndAddNew(documentNumber)
                     doc.ShouldCreate = False
+                ElseIf doc.DocumentEntity Is Nothing Then
+                    ' A later number has cleaned this document up, and it is not parsed again.
+                    Exit Sub
                 End If
 
                 doc.ParseFieldValues(lineParts, lineNumber, IsValidating)

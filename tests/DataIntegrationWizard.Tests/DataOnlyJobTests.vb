@@ -120,6 +120,23 @@ Public Class DataOnlyJobTests
     End Sub
 
     <Fact>
+    Public Sub ProcessCreateNew_SavesALineWhoseDocumentWasSavedBeforeAnotherStarted()
+        Dim wizardSettings = Settings(store.WriteFile("repeat.csv",
+            "Number,Instrument,Recorded,Grantor,Grantee,Lot",
+            "D500,Deed,01/05/2024,FIRST SELLER,,1",
+            "D501,Deed,01/05/2024,OTHER SELLER,,2",
+            "D500,Deed,01/05/2024,LATE SELLER,,3",
+            "D502,Deed,01/05/2024,LAST SELLER,,4"))
+        wizardSettings.Step2Choice = DataIntegrationWizardStep2Choice.CreateNew
+        Validate(wizardSettings)
+        Process(wizardSettings)
+
+        Dim storeText = File.ReadAllText(Path.Combine(store.Folder, "MelriBex.xml"))
+        Assert.Contains("LATE SELLER", storeText)
+        Assert.Equal(2, storeText.Split({"FIRST SELLER"}, StringSplitOptions.None).Length)
+    End Sub
+
+    <Fact>
     Public Sub ValidateCreateNew_ReportsLinesWithoutNumbersAndUnknownInstruments()
         Dim wizardSettings = Settings(store.WriteFile("faults.csv",
             "Number,Instrument,Recorded,Grantor,Grantee,Lot",

@@ -323,7 +323,7 @@ Namespace DocuPro.Services
             Else
                 CopyValuesSet(document, stored, NameOf(DocumentEntity.DocumentId), NameOf(DocumentEntity.CreateDateTime), NameOf(DocumentEntity.CreatorId))
                 stored.LastModifiedDateTime = If(document.LastModifiedDateTime, DateTime.Now)
-                If removeChildRecords Then _RemoveChildRows(s, stored.DocumentId)
+                If removeChildRecords Then _RemoveChildRows(s, stored.DocumentId) Else _RemoveRowsSavedBefore(s, stored.DocumentId, parties, legals, relatedDocument, pt55, birthAndDeath)
             End If
             Dim documentId = stored.DocumentId
             document.DocumentId = documentId
@@ -433,6 +433,20 @@ Namespace DocuPro.Services
             s.RelatedDocuments.RemoveAll(Function(r) r.DocumentId = documentId)
             s.Pt55Records.RemoveAll(Function(p) p.DocumentId = documentId)
             s.BirthsAndDeaths.RemoveAll(Function(b) b.DocumentId = documentId)
+        End Sub
+
+        ''' <summary>Deletes the rows that an earlier save of this document wrote for the given records (those with an id), so saving again replaces them.</summary>
+        Private Shared Sub _RemoveRowsSavedBefore(s As MelriBexStore, documentId As Integer, parties As List(Of PartyWithAddressAndPt55Party), legals As List(Of LegalEntity),
+                                                  relatedDocument As RelatedDocumentEntity, pt55 As Pt55Entity, birthAndDeath As BirthAndDeathEntity)
+            Dim partyIds = New HashSet(Of Integer)(If(parties, New List(Of PartyWithAddressAndPt55Party)).Where(Function(p) p IsNot Nothing AndAlso p.Party IsNot Nothing AndAlso p.Party.PartyId > 0).Select(Function(p) p.Party.PartyId))
+            s.PartyAddresses.RemoveAll(Function(a) partyIds.Contains(a.PartyId))
+            s.Pt55PartyNames.RemoveAll(Function(n) partyIds.Contains(n.PartyId))
+            s.Parties.RemoveAll(Function(p) p.DocumentId = documentId AndAlso partyIds.Contains(p.PartyId))
+            Dim legalIds = New HashSet(Of Integer)(If(legals, New List(Of LegalEntity)).Where(Function(l) l IsNot Nothing AndAlso l.LegalId > 0).Select(Function(l) l.LegalId))
+            s.Legals.RemoveAll(Function(l) l.DocumentId = documentId AndAlso legalIds.Contains(l.LegalId))
+            If relatedDocument IsNot Nothing Then s.RelatedDocuments.RemoveAll(Function(r) r.DocumentId = documentId AndAlso r.RelatedDocId = relatedDocument.RelatedDocId)
+            If pt55 IsNot Nothing Then s.Pt55Records.RemoveAll(Function(r) r.DocumentId = documentId AndAlso r.Pt55Id = pt55.Pt55Id)
+            If birthAndDeath IsNot Nothing Then s.BirthsAndDeaths.RemoveAll(Function(b) b.DocumentId = documentId AndAlso b.BirthAndDeathId = birthAndDeath.BirthAndDeathId)
         End Sub
 
         ''' <summary>Copies every image file to its place under the resource folder; "" or the first failure.</summary>
