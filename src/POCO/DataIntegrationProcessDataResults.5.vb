@@ -20,9 +20,9 @@ Namespace POCO
         ''' and instrument options in UserSettings.
         ''' </summary>
         Private Sub _WriteProcessDataNonCriticalIssueResults(args As DataIntegrationWizardDataArgs, results As DataIntegrationProcessDataResults)
-            ' The name is the fixed prefix plus StartTime in yyyyMMddhhmmss form, so reports from
+            ' The name is the fixed prefix plus StartTime in yyyyMMddHHmmss form, so reports from
             ' runs with different start times get different files.
-            Dim file_name As String = $"{process_data_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+            Dim file_name As String = $"{process_data_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Dim file_path As String = System.IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, file_name)
             Dim sb As New StringBuilder
             Dim non_critical_issue_found As Boolean
