@@ -17,9 +17,9 @@ Namespace POCO
             If results Is Nothing OrElse Me.UserSettings Is Nothing Then
                 Return
             End If
-            ' The file name ends with StartTime formatted as yyyyMMddhhmmss, so it follows the
+            ' The file name ends with StartTime formatted as yyyyMMddHHmmss, so it follows the
             ' run's start time rather than the time the report is written.
-            Dim processDataSummaryFileName As String = $"{process_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+            Dim processDataSummaryFileName As String = $"{process_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Dim processDataSummaryFilePath As String = Path.Combine(Me.UserSettings.SharedSettingsPage1.OutputFileFolder, processDataSummaryFileName)
             Dim buffer As New System.Text.StringBuilder
             ' SingleOrDefault throws if more than one mapped field targets the same field, so each
