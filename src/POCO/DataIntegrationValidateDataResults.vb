@@ -51,7 +51,7 @@ Namespace POCO
                 For Each doc As DataIntegrationWizardDocument In documentsWithLegals
                     subdivisions.AddRange((From l As DataIntegrationWizardLegal In doc.Legals Where (Not l.Subdivision.IsSubdivisionInCity) Select l.Subdivision))
                 Next
-                Return subdivisions.DistinctBy(Function(s) New With {.SubdivisionName = s.SubdivisionEntity.Name, .CityName = s.MappedCityName}).ToList
+                Return subdivisions.DistinctBy(Function(s) New With {Key .SubdivisionName = s.SubdivisionEntity.Name, Key .CityName = s.MappedCityName}).ToList
             End Get
         End Property
 
@@ -139,7 +139,7 @@ Namespace POCO
 
         Public ReadOnly Property DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex As List(Of DataIntegrationWizardDocument)
             Get
-                Return (From d As DataIntegrationWizardDocument In Documents Where (d IsNot Nothing AndAlso d.Instrument IsNot Nothing AndAlso Not d.Instrument.MappedInstrumentNameExistsInMelriBex)).ToList.DistinctBy(Function(d) New With {d.Instrument.LineNumber}).ToList
+                Return (From d As DataIntegrationWizardDocument In Documents Where (d IsNot Nothing AndAlso d.Instrument IsNot Nothing AndAlso Not d.Instrument.MappedInstrumentNameExistsInMelriBex)).ToList.DistinctBy(Function(d) New With {Key d.Instrument.LineNumber}).ToList
             End Get
         End Property
 
@@ -302,7 +302,7 @@ Namespace POCO
                 For Each doc As DataIntegrationWizardDocument In documentsWithLegals
                     subdivisions.AddRange((From l In doc.Legals Where (l.ShouldCreate) Select l.Subdivision).Where(Function(s) s.ShouldCreate).Select(Function(r) r))
                 Next
-                subdivisions = subdivisions.DistinctBy(Function(s) New With {.subdivisionName = s.SubdivisionEntity.Name, .cityName = s.MappedCityName}).ToList
+                subdivisions = subdivisions.DistinctBy(Function(s) New With {Key .subdivisionName = s.SubdivisionEntity.Name, Key .cityName = s.MappedCityName}).ToList
                 Return subdivisions
             End Get
         End Property
@@ -323,7 +323,7 @@ Namespace POCO
 
         Public ReadOnly Property InstrumentsToAdd As List(Of InstrumentEntity)
             Get
-                Return (From d In Documents Where d.ShouldCreate Select i = d.Instrument Where i.ShouldCreate Select i.InstrumentEntity).DistinctBy(Function(rd) rd.Name).ToList
+                Return (From d In Documents Where d.ShouldCreate Select i = d.Instrument Where i IsNot Nothing AndAlso i.ShouldCreate Select i.InstrumentEntity).DistinctBy(Function(rd) rd.Name).ToList
             End Get
         End Property
 
@@ -351,7 +351,7 @@ Namespace POCO
 
         Public ReadOnly Property DocumentsInFile As Integer
             Get
-                Return Documents.Count + LinesWithoutDocumentNumbers.Count
+                Return Documents.Count
             End Get
         End Property
 
@@ -442,7 +442,7 @@ Namespace POCO
             ' throw.
             DocumentNumberFieldIndex = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocuProField.DocumentNumber).FieldIndex
             ' When no instrument field is mapped, -1 is stored. The reports enable their
-            ' instrument sections only for a positive index, so those sections are then left out.
+            ' instrument sections only for a non-negative index, so those sections are then left out.
             InstrumentNameFieldIndex = If(UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field = DocuProField.InstrumentName)?.FieldIndex, -1)
             _documentService = New DocumentService(dbConnectionString)
 
@@ -548,7 +548,7 @@ Namespace POCO
             ' All three files share the same StartTime stamp, so one run's reports carry the same
             ' suffix. This file and the critical file put a space before the stamp; the summary
             ' file uses an underscore.
-            Dim criticalIssueFileName As String = $"{validate_data_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+            Dim criticalIssueFileName As String = $"{validate_data_non_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Dim criticalIssueFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, criticalIssueFileName)
             Dim results_text As New StringBuilder
             Dim foundCriticalIssues As Boolean
@@ -615,7 +615,7 @@ Namespace POCO
                 End If
             End If
 
-            If results.InstrumentNameFieldIndex > 0 Then
+            If results.InstrumentNameFieldIndex >= 0 Then
                 ' Instrument problems are split by option. With AddAndLog, unknown instruments are
                 ' listed here and missing names go to the critical report. With UseDefaultAndLog,
                 ' both are listed here. With SkipDocumentAndLog, both go to the critical report.
@@ -748,7 +748,7 @@ Namespace POCO
 
         Private Sub _WriteValidateDataCriticalIssueResults(ByVal args As DataIntegrationWizardDataArgs, ByVal results As DataIntegrationValidateDataResults)
 
-            Dim criticalIssueFileName As String = $"{validate_data_critical_issues_file_name} {StartTime.ToString("yyyyMMddhhmmss")}.txt"
+            Dim criticalIssueFileName As String = $"{validate_data_critical_issues_file_name} {StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Dim criticalIssueFilePath As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, criticalIssueFileName)
 
             Dim results_text As New StringBuilder
@@ -757,8 +757,8 @@ Namespace POCO
             ' The birth and death sections appear only when a mapped field carries these codes,
             ' whatever records the file holds. Two mappings with the same code would make
             ' SingleOrDefault throw.
-            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField.Field = 1107)
-            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField.Field = 1205)
+            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1107)
+            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1205)
             Dim hasBirthRecords As Boolean = (birthField IsNot Nothing)
             Dim hasDeathRecords As Boolean = (deathField IsNot Nothing)
 
@@ -797,7 +797,7 @@ Namespace POCO
                 foundCriticalIssues = True
             End If
 
-            If results.InstrumentNameFieldIndex > 0 Then
+            If results.InstrumentNameFieldIndex >= 0 Then
                 If UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                     If results.InstrumentsMissingInstrumentNames.Any Then
                         results_text.AppendLine("*******************************************************************************")
@@ -1015,18 +1015,18 @@ Namespace POCO
             If results Is Nothing OrElse UserSettings Is Nothing Then
                 Exit Sub
             End If
-            Dim validate_data_result_filename As String = $"{validate_data_summary_file_name}_{StartTime.ToString("yyyyMMddhhmmss")}.txt"
+            Dim validate_data_result_filename As String = $"{validate_data_summary_file_name}_{StartTime.ToString("yyyyMMddHHmmss")}.txt"
             Dim validate_data_result_file_path As String = IO.Path.Combine(UserSettings.SharedSettingsPage1.OutputFileFolder, validate_data_result_filename)
 
             Dim results_text As New StringBuilder
 
             ' PT55 lines appear only when a mapped field carries this code, the same rule as for
             ' birth and death.
-            Dim ptField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField.Field = 516)
+            Dim ptField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 516)
             Dim hasPTRecords As Boolean = (ptField IsNot Nothing)
 
-            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField.Field = 1107)
-            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField.Field = 1205)
+            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1107)
+            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1205)
             Dim hasBirthRecords As Boolean = (birthField IsNot Nothing)
             Dim hasDeathRecords As Boolean = (deathField IsNot Nothing)
 
@@ -1079,7 +1079,7 @@ Namespace POCO
 
             ' This mirrors the instrument split used by the two issue reports. Missing names are
             ' counted per instrument entry, and unknown instruments per document entry.
-            If results.InstrumentNameFieldIndex > 0 Then
+            If results.InstrumentNameFieldIndex >= 0 Then
                 If UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                     results_text.AppendLine($"Number of documents without the mapped instrument (name): {results.InstrumentsMissingInstrumentNames.Count.ToString("N0")}")
                 Else
@@ -1128,7 +1128,7 @@ Namespace POCO
             results_text.AppendLine("******************* Non Critical Issues - Proceed with caution *******************")
             results_text.AppendLine()
 
-            If results.InstrumentNameFieldIndex > 0 Then
+            If results.InstrumentNameFieldIndex >= 0 Then
                 If UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                     results_text.AppendLine($"Number of documents where the mapped instrument does not exist in MelriBex: {results.DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex.Count.ToString("N0")}")
                 Else
