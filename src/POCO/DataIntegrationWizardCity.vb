@@ -55,7 +55,7 @@ Namespace POCO
 			' Exactly one mapped City field is required: a second mapping makes SingleOrDefault
 			' throw, and none leaves mappedField Nothing, which fails on the next line.
 			Dim mappedField = UserSettings.MappedFieldSettings.MappedFields _
-		.Where(Function(mf) mf.MappedMelriBexField.Field = E_MelriBexFields.City) _
+		.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = E_MelriBexFields.City) _
 		.SingleOrDefault()
 
 			Dim cityNameFromDataFile = lineParts(mappedField.FieldIndex).Trim

@@ -88,11 +88,11 @@ Public Class DataIntegrationWizardDocument
         ExistingCities = cities
         ExistingSubdivisions = subdivisions
         AreLegalFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("legals", StringComparison.OrdinalIgnoreCase))
-        ArePartyFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField.TableName.Equals("parties", StringComparison.OrdinalIgnoreCase))
+        ArePartyFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("parties", StringComparison.OrdinalIgnoreCase))
         AreBirthAndDeathFieldsMapped = UserSettings.MappedFieldSettings.MappedFields.Any(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("birthanddeath", StringComparison.OrdinalIgnoreCase))
         ' Each single-field mapping looked up with SingleOrDefault must appear at most once in the
         ' mapped fields. Otherwise SingleOrDefault throws InvalidOperationException.
-        Dim mappedInstrumentField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.InstrumentName).SingleOrDefault
+        Dim mappedInstrumentField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.InstrumentName).SingleOrDefault
         IsInstrumentNameFieldMapped = mappedInstrumentField IsNot Nothing
 
         Dim utilitiesService As New UtilitiesService(_ConnectionString)
@@ -166,7 +166,7 @@ Public Class DataIntegrationWizardDocument
         ExistsInMelriBex = ds.DoesDocumentExist(DocumentEntity.DocumentNumber, DocumentEntity.DepartmentId.Value)
         ShouldCreate = Not ExistsInMelriBex
 
-        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias).SingleOrDefault
+        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias).SingleOrDefault
         If (ShouldCreate) Then
             ' Instrument validations.
             If (IsInstrumentNameFieldMapped) Then
@@ -201,7 +201,7 @@ Public Class DataIntegrationWizardDocument
 
                 If (ShouldCreate) Then
                     ' Check related document.
-                    Dim mappedRelatedDoc = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.RelatedDocument).SingleOrDefault
+                    Dim mappedRelatedDoc = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.RelatedDocument).SingleOrDefault
                     If (mappedRelatedDoc IsNot Nothing) Then
                         RelatedDocument = New DataIntegrationWizardRelatedDocument(UserSettings, ConnectionString, lineNumber)
                         RelatedDocument.ValidateFieldValues(lineParts)
@@ -215,14 +215,14 @@ Public Class DataIntegrationWizardDocument
                         Legals.Add(legal)
                     End If
 
-                    Dim mappedAssessorNumber = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.AssessorNumber).SingleOrDefault
+                    Dim mappedAssessorNumber = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.AssessorNumber).SingleOrDefault
                     If (mappedAssessorNumber IsNot Nothing) Then
                         Dim assessorNumber = lineParts(mappedAssessorNumber.FieldIndex).Trim
                         DocumentEntity.AssessorNumbers.Add(New AssessorNumberEntity With {.AssessorNumber1 = assessorNumber})
                     End If
 
-                    Dim mappedGrantor = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault
-                    Dim mappedGrantee = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.Grantee).SingleOrDefault
+                    Dim mappedGrantor = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault
+                    Dim mappedGrantee = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantee).SingleOrDefault
 
                     If (mappedGrantor IsNot Nothing) Then
 
@@ -265,12 +265,12 @@ Public Class DataIntegrationWizardDocument
                             If (PT55Record Is Nothing) Then
                                 ' An existing PT55Record is reused, with its context fields
                                 ' refreshed so it validates against this line and document.
-                                PT55Record = New DataIntegrationWizardPT55(UserSettings, lineNumber, ConnectionString, Instrument.MappedInstrumentName, DocumentEntity.DocumentNumber)
+                                PT55Record = New DataIntegrationWizardPT55(UserSettings, lineNumber, ConnectionString, If(Instrument IsNot Nothing, Instrument.MappedInstrumentName, Nothing), DocumentEntity.DocumentNumber)
                             Else
                                 PT55Record.UserSettings = UserSettings
                                 PT55Record.LineNumber = lineNumber
                                 PT55Record.ConnectionString = ConnectionString
-                                PT55Record.InstrumentName = Instrument.MappedInstrumentName
+                                PT55Record.InstrumentName = If(Instrument IsNot Nothing, Instrument.MappedInstrumentName, Nothing)
                                 PT55Record.DocumentNumber = DocumentEntity.DocumentNumber
                             End If
                             PT55Record.ValidatePT55Record()
@@ -402,7 +402,7 @@ Public Class DataIntegrationWizardDocument
 
         ElseIf (Not String.IsNullOrWhiteSpace(preProcessedValue) AndAlso mappedField.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias) Then
             ' Process PT55 grantee name.
-            Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias).SingleOrDefault
+            Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias).SingleOrDefault
             Dim pt55 As Boolean
             If (mappedInstrumentTypeField IsNot Nothing) Then
                 ' Any value that parses as a boolean, true or false, rebuilds and validates the
@@ -551,7 +551,7 @@ Public Class DataIntegrationWizardDocument
     Private Function _DoesLineContainLegal(lineParts As String()) As Boolean
         Dim containsLegal As Boolean = False
 
-        For Each mappedField As DataIntegrationWizardMappedField In (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.TableName.Equals("legals", StringComparison.OrdinalIgnoreCase))
+        For Each mappedField As DataIntegrationWizardMappedField In (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("legals", StringComparison.OrdinalIgnoreCase))
             Dim fieldValue As String = lineParts(mappedField.FieldIndex).Trim
             If Not String.IsNullOrWhiteSpace(fieldValue) Then
                 containsLegal = True
@@ -564,7 +564,7 @@ Public Class DataIntegrationWizardDocument
     Private Function _DoesLineContainBirthAndDeath(lineParts As String()) As Boolean
         Dim containsBirthAndDeath As Boolean = False
 
-        For Each mappedField As DataIntegrationWizardMappedField In (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.TableName.Equals("birthanddeath", StringComparison.OrdinalIgnoreCase))
+        For Each mappedField As DataIntegrationWizardMappedField In (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.TableName.Equals("birthanddeath", StringComparison.OrdinalIgnoreCase))
             Dim fieldValue As String = lineParts(mappedField.FieldIndex).Trim
             If Not String.IsNullOrWhiteSpace(fieldValue) Then
                 containsBirthAndDeath = True
@@ -699,8 +699,10 @@ Public Class DataIntegrationWizardDocument
                 Dim success As Boolean = Date.TryParse(preProcessedValue, date1)
                 If success Then
                     DocumentEntity.DateRecorded = date1
-                Else
+                ElseIf UserSettings.SharedSettingsPage1.DefaultRecordDate.HasValue Then
                     DocumentEntity.DateRecorded = New Date(UserSettings.SharedSettingsPage1.DefaultRecordDate.Value.Year, UserSettings.SharedSettingsPage1.DefaultRecordDate.Value.Month, UserSettings.SharedSettingsPage1.DefaultRecordDate.Value.Day)
+                Else
+                    DocumentEntity.DateRecorded = _GetRecordDate()
                 End If
 
                 ' With no RecordTime column mapped, nothing else will set the time of day. The
@@ -991,7 +993,7 @@ Public Class DataIntegrationWizardDocument
                     If (_newGrantor Is Nothing) Then
                         ' Each party is created once per line, from its own mapped column. The
                         ' party holder is only made when that column is non-blank.
-                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault
+                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault
                         If (mappedInstrumentTypeField IsNot Nothing) Then
                             Dim partyName = lineParts(mappedInstrumentTypeField.FieldIndex).Trim
                             If (Not String.IsNullOrWhiteSpace(partyName)) Then
@@ -1003,11 +1005,11 @@ Public Class DataIntegrationWizardDocument
                     End If
                 ElseIf (mappedField.MappedMelriBexField.Field = MelriBexFields.Grantee) Then
                     If (_newGrantee Is Nothing) Then
-                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.Grantee).SingleOrDefault
+                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantee).SingleOrDefault
                         If (mappedInstrumentTypeField IsNot Nothing) Then
                             Dim partyName = lineParts(mappedInstrumentTypeField.FieldIndex).Trim
                             If (Not String.IsNullOrWhiteSpace(partyName)) Then
-                                _newGrantee = New DataIntegrationWizardParty(partyName, PartyTypes.Grantor, UserSettings)
+                                _newGrantee = New DataIntegrationWizardParty(partyName, PartyTypes.Grantee, UserSettings)
                                 _newGrantee.Party = New PartyEntity With {.PartyType = PartyTypes.Grantee}
                                 _SetPropertyValueFromString(_newGrantee.Party, mappedField, fieldValue, itemProperty)
                             End If
@@ -1022,6 +1024,7 @@ Public Class DataIntegrationWizardDocument
                 ' grantor and all others to the grantee. The matching party column must already
                 ' have built that party on this line.
                 If (mappedField.MappedMelriBexField.Field.ToString().ToLower().Contains("grantor")) Then
+                    If (_newGrantor Is Nothing) Then Exit Sub
                     If (_newGrantor.PartyAddress Is Nothing) Then
                         _newGrantor.PartyAddress = New PartyAddressEntity()
                     End If
@@ -1033,6 +1036,7 @@ Public Class DataIntegrationWizardDocument
                         _SetPropertyValueFromString(_newGrantor.PartyAddress, mappedField, fieldValue, itemProperty)
                     End If
                 Else
+                    If (_newGrantee Is Nothing) Then Exit Sub
                     If (_newGrantee.PartyAddress Is Nothing) Then
                         _newGrantee.PartyAddress = New PartyAddressEntity()
                     End If
@@ -1191,7 +1195,7 @@ Public Class DataIntegrationWizardDocument
                             newInstrument.Name = newInstrument.Name.ToUpper
                         End If
 
-                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias).SingleOrDefault
+                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.InstrumentNameAlias).SingleOrDefault
                         If (mappedInstrumentTypeField IsNot Nothing) Then
                             Dim blnPT55 As Boolean
                             ' The new instrument is marked PT55 only when the alias column parses
