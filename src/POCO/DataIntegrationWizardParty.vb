@@ -3,6 +3,7 @@ Imports DocuPro.Common
 Imports DocuPro.Common.Entities
 Imports DocuPro.Common.Enums
 Imports NameParser
+Imports System.Text.RegularExpressions
 
 Namespace POCO
     Public Class DataIntegrationWizardParty
@@ -67,9 +68,9 @@ Namespace POCO
             If Party IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(Party.PartyName) Then
                 Dim parser = New HumanName(Party.PartyName, Prefer.Default)
                 Pt55Party = New Pt55PartyNameEntity
-                ' This is a substring test on the lowercased name, so any name containing these
-                ' letters, such as "Lincoln", takes the company branch.
-                If Party.PartyName.ToLower.Contains("inc") OrElse Party.PartyName.ToLower.Contains("corporation") OrElse Party.PartyName.ToLower.Contains("llc") OrElse Party.PartyName.ToLower.Contains("corp") OrElse Party.PartyName.ToLower.Contains("llp") Then
+                ' This is a whole-word test on the name, ignoring case, so a name that only
+                ' contains these letters, such as "Lincoln", does not take the company branch.
+                If Regex.IsMatch(Party.PartyName, "\b(inc|incorporated|corporation|llc|corp|llp)\b", RegexOptions.IgnoreCase) Then
                     ' Companies keep the whole parsed name as the last name and leave the first
                     ' name blank.
                     Pt55Party.LastName = If(UserSettings.SharedSettingsPage1.AllCaps, parser.FullName.ToUpper(), parser.FullName)
