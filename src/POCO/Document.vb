@@ -1641,7 +1641,7 @@ Public Class Document
 
                     If Not String.IsNullOrWhiteSpace(existingFieldValue) Then
                         stringBuilder.Append(existingFieldValue)
-                        stringBuilder.Append($"{mappedField.FileFieldName}: {fieldValue}")
+                        stringBuilder.AppendLine($"{mappedField.FileFieldName}: {fieldValue}")
                         fieldValue = stringBuilder.ToString
                     Else
                         stringBuilder.AppendLine($"{mappedField.FileFieldName}: {fieldValue}")
