@@ -76,9 +76,9 @@ Namespace POCO
             buffer.AppendLine($"Number of lines missing the document number: {results.LinesWithoutDocumentNumbers.Count.ToString("N0")}")
             buffer.AppendLine($"Number of documents where an error occurred while processing: {results.DocumentsWithProcessingErrors.Count.ToString("N0")}")
             buffer.AppendLine($"Number of documents where an error occurred while saving: {results.DocumentsWithSaveErrors.Count.ToString("N0")}")
-            ' Instrument issues are reported only when InstrumentNameFieldIndex is above zero.
+            ' Instrument issues are reported only when InstrumentNameFieldIndex is 0 or above.
             ' UseDefaultAndLog writes no line here. AddAndLog reports only the missing-name count.
-            If results.InstrumentNameFieldIndex > 0 Then
+            If results.InstrumentNameFieldIndex >= 0 Then
                 If UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizard.Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                     buffer.AppendLine($"Number of documents without the mapped instrument (name): {results.InstrumentsMissingInstrumentNames.Count.ToString("N0")}")
                 ElseIf UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizard.Enums.DataIntegrationWizardInvalidInstrumentOptions.UseDefaultAndLog Then

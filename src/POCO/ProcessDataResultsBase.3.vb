@@ -112,9 +112,8 @@ Namespace POCO
 
         Public ReadOnly Property DocumentsInFile As Integer
             Get
-                ' Lines without a document number never become entries in Documents, so they are
-                ' added separately to give the total count of records in the file.
-                Return Documents.Count + LinesWithoutDocumentNumbers.Count
+                ' Lines without a document number are already in Documents as placeholders.
+                Return Documents.Count
             End Get
         End Property
 

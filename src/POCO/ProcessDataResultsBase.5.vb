@@ -124,10 +124,9 @@ Namespace POCO
                 End If
             End If
 
-            ' An index of 0 counts as not mapped here, while the customer check below treats 0 as
-            ' mapped. Instrument sections are written only for the three options tested in this
-            ' chain.
-            If (Me.InstrumentNameFieldIndex > 0 OrElse Me.InstrumentCodeFieldIndex > 0) AndAlso
+            ' An index of 0 or above counts as mapped, as in the customer check below. Instrument
+            ' sections are written only for the three options tested in this chain.
+            If (Me.InstrumentNameFieldIndex >= 0 OrElse Me.InstrumentCodeFieldIndex >= 0) AndAlso
                     UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                 If MappedInstrumentsThatDoNotExistInMelriBex.Any Then
                     sb.AppendLine("*******************************************************************************")
@@ -143,11 +142,11 @@ Namespace POCO
                     For Each doc As Document In DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex.OrderBy(Function(r) r.DocumentNumber).ToList
                         sb.AppendLine(String.Format("{0}Document Number: {1}", vbTab, doc.DocumentNumber))
 
-                        If Me.InstrumentNameFieldIndex > 0 Then
+                        If Me.InstrumentNameFieldIndex >= 0 Then
                             sb.AppendLine(String.Format("{0}Instrument Name: {1}", vbTab, doc.Instrument.MappedInstrumentName))
                         End If
 
-                        If Me.InstrumentCodeFieldIndex > 0 Then
+                        If Me.InstrumentCodeFieldIndex >= 0 Then
                             sb.AppendLine(String.Format("{0}Instrument Code: {1}", vbTab, doc.Instrument.MappedInstrumentCode))
                         End If
 
@@ -160,7 +159,7 @@ Namespace POCO
 
                     atLeastOneNonCriticalIssueFound = True
                 End If
-            ElseIf (Me.InstrumentNameFieldIndex > 0 OrElse Me.InstrumentCodeFieldIndex > 0) AndAlso
+            ElseIf (Me.InstrumentNameFieldIndex >= 0 OrElse Me.InstrumentCodeFieldIndex >= 0) AndAlso
                     UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizardInvalidInstrumentOptions.UseDefaultAndLog Then
                 If MappedInstrumentsThatDoNotExistInMelriBex.Any Then
                     sb.AppendLine("*******************************************************************************")
@@ -172,14 +171,14 @@ Namespace POCO
                     ' code are mapped. Duplicates collapse, so three documents with the same
                     ' unknown name produce one line. No document or line numbers are given in this
                     ' mode.
-                    If InstrumentNameFieldIndex > 0 Then
+                    If InstrumentNameFieldIndex >= 0 Then
                         Dim justDocs = (From d In DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex
                                         Select d.Instrument.MappedInstrumentName).Distinct.OrderBy(Function(i) i).ToList
 
                         For Each doc As String In justDocs
                             sb.AppendLine(String.Format("{0}Instrument Name: {1}", vbTab, doc))
                         Next
-                    ElseIf InstrumentCodeFieldIndex > 0 Then
+                    ElseIf InstrumentCodeFieldIndex >= 0 Then
                         Dim justDocs = (From d In DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex
                                         Select d.Instrument.MappedInstrumentCode).Distinct.OrderBy(Function(i) i).ToList
 
@@ -216,7 +215,7 @@ Namespace POCO
 
                     atLeastOneNonCriticalIssueFound = True
                 End If
-            ElseIf (Me.InstrumentNameFieldIndex > 0 OrElse Me.InstrumentCodeFieldIndex > 0) AndAlso
+            ElseIf (Me.InstrumentNameFieldIndex >= 0 OrElse Me.InstrumentCodeFieldIndex >= 0) AndAlso
                     UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizardInvalidInstrumentOptions.SkipDocumentAndLog Then
                 ' do nothing about this
             End If

@@ -133,8 +133,8 @@ Partial Public Class ProcessDataResultsBase
             writtenSomething = True
         End If
 
-        ' This runs only when a name or code column index is positive.
-        If Me.InstrumentNameFieldIndex > 0 OrElse Me.InstrumentCodeFieldIndex > 0 Then
+        ' This runs only when a name or code column is mapped (index 0 or above).
+        If Me.InstrumentNameFieldIndex >= 0 OrElse Me.InstrumentCodeFieldIndex >= 0 Then
             If Me.UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizard.Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                 ' Apart from the surrounding option check, this block and the missing name or code
                 ' block under SkipDocumentAndLog are the same. Keep both in step when the output
@@ -185,11 +185,11 @@ Partial Public Class ProcessDataResultsBase
                         ' When both name and code are mapped, only names are listed. The header
                         ' counts documents, but the rows are distinct sorted names, so there can
                         ' be fewer rows than the count.
-                        If Me.InstrumentNameFieldIndex > 0 Then
+                        If Me.InstrumentNameFieldIndex >= 0 Then
                             For Each i In (From x In Me.MappedInstrumentsThatDoNotExistInMelriBex.Select(Function(d) d.MappedInstrumentName).Distinct Order By x).ToList()
                                 sb.AppendLine($"{vbTab}Instrument Name: {i}")
                             Next
-                        ElseIf Me.InstrumentCodeFieldIndex > 0 Then
+                        ElseIf Me.InstrumentCodeFieldIndex >= 0 Then
                             For Each i In (From d In Me.MappedInstrumentsThatDoNotExistInMelriBex Select x = d.MappedInstrumentCode Distinct Order By x).ToList()
                                 sb.AppendLine($"{vbTab}Instrument Code: {i}")
                             Next

@@ -6,7 +6,7 @@ Partial Public Class ProcessDataResultsBase
                                                       hasDeathMapped As Boolean)
 
         'InstrumentsWithMappedInstrumentAndMissingMappedInstrument
-        If InstrumentNameFieldIndex > 0 OrElse InstrumentCodeFieldIndex > 0 Then
+        If InstrumentNameFieldIndex >= 0 OrElse InstrumentCodeFieldIndex >= 0 Then
             If UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                 outputBuilder.AppendLine(String.Format("Number of documents where the mapped instrument does not exist in MelriBex: {0}",
                                                        DocumentsWithMappedInstrumentsThatDoNotExistInMelriBex.Count.ToString("N0")))
@@ -86,7 +86,7 @@ Partial Public Class ProcessDataResultsBase
                                                LinesWithoutDocumentNumbers.Count.ToString("N0")))
 
         'InstrumentsWithMappedInstrumentAndMissingMappedInstrument
-        If InstrumentNameFieldIndex > 0 OrElse InstrumentCodeFieldIndex > 0 Then
+        If InstrumentNameFieldIndex >= 0 OrElse InstrumentCodeFieldIndex >= 0 Then
             If UserSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = Enums.DataIntegrationWizardInvalidInstrumentOptions.AddAndLog Then
                 outputBuilder.AppendLine(String.Format("Number of documents without the mapped instrument: {0}",
                                                            InstrumentsMissingInstrumentNameOrCode.Count.ToString("N0")))

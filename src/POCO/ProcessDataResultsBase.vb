@@ -131,9 +131,9 @@ Partial Public Class ProcessDataResultsBase
             Dim instrumentCodeFieldSetting = Me.UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.InstrumentCode).SingleOrDefault
             Me.InstrumentNameFieldIndex = If(instrumentNameFieldSetting IsNot Nothing, instrumentNameFieldSetting.FieldIndex, -1)
             Me.InstrumentCodeFieldIndex = If(instrumentCodeFieldSetting IsNot Nothing, instrumentCodeFieldSetting.FieldIndex, -1)
-            ' Duplicates are removed by instrument name only when the name field index is above
-            ' zero; any other index, including 0 and -1, removes them by instrument code.
-            Return If(Me.InstrumentNameFieldIndex > 0, instruments.DistinctBy(Function(i) i.MappedInstrumentName).ToList, instruments.DistinctBy(Function(i) i.MappedInstrumentCode).ToList)
+            ' Duplicates are removed by instrument name whenever the name field is mapped (index
+            ' zero or above); an index of -1 removes them by instrument code.
+            Return If(Me.InstrumentNameFieldIndex >= 0, instruments.DistinctBy(Function(i) i.MappedInstrumentName).ToList, instruments.DistinctBy(Function(i) i.MappedInstrumentCode).ToList)
         End Get
     End Property
 

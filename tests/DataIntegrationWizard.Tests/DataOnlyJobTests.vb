@@ -152,6 +152,23 @@ Public Class DataOnlyJobTests
     End Sub
 
     <Fact>
+    Public Sub ValidateCreateNew_ListsEachUnknownInstrumentOfAFirstColumn()
+        Dim wizardSettings = Mapping.DataSettings(store, store.WriteFile("first.csv",
+                "Instrument,Number",
+                "Easement,D600",
+                "Right Of Way,D601"),
+            (DataIntegrationWizardMelriBexFields.InstrumentName, "Instruments", "Name"),
+            (DataIntegrationWizardMelriBexFields.DocNumber, "Documents", "DocumentNumber"))
+        wizardSettings.Step2Choice = DataIntegrationWizardStep2Choice.CreateNew
+        wizardSettings.SharedSettingsPage2.InvalidMappedInstrumentOption = DataIntegrationWizardInvalidInstrumentOptions.UseDefaultAndLog
+        Validate(wizardSettings)
+
+        Dim nonCritical = Mapping.Report(wizardSettings, "Validate Data - Non Critical").ToUpper()
+        Assert.Contains("INSTRUMENT NAME: EASEMENT", nonCritical)
+        Assert.Contains("INSTRUMENT NAME: RIGHT OF WAY", nonCritical)
+    End Sub
+
+    <Fact>
     Public Sub ProcessUpdateIndexing_ReplacesTheChildRecordsOfExistingDocumentsOnly()
         Dim wizardSettings = Settings(CreateFile())
         wizardSettings.Step2Choice = DataIntegrationWizardStep2Choice.CreateNew
