@@ -69,7 +69,7 @@ Public Class Subdivision
             If cityFieldMapping IsNot Nothing Then
                 MappedCityName = lineParts(cityFieldMapping.FieldIndex).Trim()
 
-                Dim matchedSubdivision = If(SubdivisionEntity.CityId IsNot Nothing,
+                Dim matchedSubdivision = If(Not String.IsNullOrWhiteSpace(MappedCityName),
                                             (From s In ExistingSubdivisions
                                              Join
                                                  c In ExistingCities On s.CityId Equals c.CityId

@@ -26,4 +26,19 @@ Public Class SubdivisionTests
         Assert.True(unknown.ShouldCreate)
     End Sub
 
+    <Fact>
+    Public Sub ValidateFieldValues_WithCitiesTakesTheSubdivisionOfTheMappedCity()
+        Dim settings As New DataIntegrationWizardSettings
+        settings.SharedSettingsPage1.LegalIndexing = LegalIndexingOptions.CityAndSubdivision
+        settings.MappedFieldSettings.MappedFields.Add(New DataIntegrationWizardMappedField("Subdivision") With {.FieldIndex = 0, .MappedMelriBexField = New MelriBexField With {.Field = DataIntegrationWizardMelriBexFields.SubdivisionName}})
+        settings.MappedFieldSettings.MappedFields.Add(New DataIntegrationWizardMappedField("City") With {.FieldIndex = 1, .MappedMelriBexField = New MelriBexField With {.Field = DataIntegrationWizardMelriBexFields.City}})
+        Dim cities As New List(Of CityEntity) From {New CityEntity With {.CityId = 1, .CityName = "Springfield"}, New CityEntity With {.CityId = 2, .CityName = "Shelbyville"}}
+        Dim existing As New List(Of SubdivisionEditItem) From {New SubdivisionEditItem With {.SubdivisionID = 10, .CityId = 1, .Name = "Oak Hills"}, New SubdivisionEditItem With {.SubdivisionID = 20, .CityId = 2, .Name = "Oak Hills"}}
+
+        Dim subdivision As New Subdivision(settings, 2, cities, existing)
+        subdivision.ValidateFieldValues({"oak hills", "Shelbyville"})
+        Assert.Equal(20, subdivision.SubdivisionEntity.SubdivisionId)
+        Assert.Equal(2, subdivision.SubdivisionEntity.CityId)
+    End Sub
+
 End Class
