@@ -43,7 +43,7 @@ Public Class SaveSettingsForm
         If String.IsNullOrWhiteSpace(Me.TextBoxSettingsSaveName.Text) Then
             MessageBox.Show(Me,
                             "Please enter a name for your saved settings",
-                            If(Me.IsForSharedSettingsPage1, "Save Shared Settings", "Save Field Mappings"),
+                            If(Me.IsForSharedSettingsPage1 OrElse Me.IsForSharedSettingsPage2, "Save Shared Settings", "Save Field Mappings"),
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
             ' The OK button's DialogResult would otherwise close the form; None keeps it open so
@@ -62,7 +62,7 @@ Public Class SaveSettingsForm
             If IO.File.Exists(fullFilePath) Then
                 Dim result = MessageBox.Show(Me,
                                              "Name already used, do you want to overwrite your existing settings?",
-                                             If(Me.IsForSharedSettingsPage1, "Save Shared Settings", "Save Field Mappings"),
+                                             If(Me.IsForSharedSettingsPage1 OrElse Me.IsForSharedSettingsPage2, "Save Shared Settings", "Save Field Mappings"),
                                              MessageBoxButtons.YesNo,
                                              MessageBoxIcon.Question)
 
