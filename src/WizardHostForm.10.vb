@@ -170,7 +170,6 @@ Partial Public Class WizardHostForm
             GroupBoxImageMapping.Enabled = True
             DatabaseSettingsControlMain.Enabled = True
             ComboBoxDepartmentSelection.Enabled = True
-            GroupBoxImageMapping.Enabled = False
             ' These four follow whether a data file is part of the run; they are off for
             ' images-only.
             GroupBoxDocumentDate.Enabled = Not PersistedData.Step1Choice = Enums.DataIntegrationWizardStep1Choice.ImagesOnly
