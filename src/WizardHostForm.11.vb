@@ -40,12 +40,12 @@ Partial Public Class WizardHostForm
             Catch ex As SqlException
                 _DisplaySqlError()
                 ' A database error is shown and the same line is passed in once more. A second
-                ' error from this call is not caught by this Try and ends the run.
-                _processDataFileLine(dataProcessing, currentLine, onFinalLine, lastLine)
+                ' error from this call is shown as well and the line is skipped.
+                _retryDataFileLine(dataProcessing, currentLine, onFinalLine, lastLine)
 
             Catch ex As EntityException
                 _DisplaySqlError()
-                _processDataFileLine(dataProcessing, currentLine, onFinalLine, lastLine)
+                _retryDataFileLine(dataProcessing, currentLine, onFinalLine, lastLine)
 
             Catch ex As Exception
                 Throw ex
@@ -81,6 +81,16 @@ Partial Public Class WizardHostForm
         End If
         ' The value passed is the line number, not a percentage.
         _integrationWorker.ReportProgress(lineNumber)
+    End Sub
+
+    Private Sub _retryDataFileLine(results As ProcessDataResults, lineNumber As Integer, onFinalLine As Boolean, line As String)
+        Try
+            _processDataFileLine(results, lineNumber, onFinalLine, line)
+        Catch ex As SqlException
+            _DisplaySqlError()
+        Catch ex As EntityException
+            _DisplaySqlError()
+        End Try
     End Sub
 
     Private Function _ProcessDeleteFromFile(args As DataIntegrationWizardArgs) As DeleteDataResults
