@@ -239,10 +239,13 @@ Partial Public Class WizardHostForm
             GroupBoxDataOnlyChoices.Visible = True
             GroupBoxImagesAndDataChoices.Visible = False
             ' A data file with mapped images allows only Create New. The other data-only actions
-            ' are disabled, but their Checked state is not cleared here.
+            ' are disabled and their Checked state is cleared here.
             RadioButtonDataOnlyUpdateIndexingOnExisting.Enabled = False
             RadioButtonDataOnlyPermanentlyDelete.Enabled = False
             RadioButtonDataOnlyAnalyze.Enabled = False
+            RadioButtonDataOnlyUpdateIndexingOnExisting.Checked = False
+            RadioButtonDataOnlyPermanentlyDelete.Checked = False
+            RadioButtonDataOnlyAnalyze.Checked = False
             WizardPageStep2.DescriptionText = "Data Only (With Image mappings)"
             RadioButtonDataOnlyCreateNew.Text = "Create New Documents"
 
@@ -301,7 +304,7 @@ Partial Public Class WizardHostForm
                     e.Valid = False
                     e.ErrorText = "Please make a selection"
                 End If
-            ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.DataOnly Then
+            ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.DataOnly OrElse PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.DataFileWithMappedImages Then
                 If (RadioButtonDataOnlyCreateNew.Checked = False) AndAlso (RadioButtonDataOnlyUpdateIndexingOnExisting.Checked = False) AndAlso (RadioButtonDataOnlyPermanentlyDelete.Checked = False) AndAlso (RadioButtonDataOnlyAnalyze.Checked = False) Then
                     e.Valid = False
                     e.ErrorText = "Please make a selection"
