@@ -51,7 +51,7 @@ Partial Public Class WizardHostForm
                     ' chosen.
                     If CInt(ComboBoxFilenameFormat.SelectedValue) = 0 Then
                         e.Valid = False
-                        e.ErrorText = "Please select the filename format"
+                        e.ErrorText = _AppendErrorText(e.ErrorText, "Please select the filename format")
                     End If
 
                 Case Enums.DataIntegrationWizardStep1Choice.DataOnly,
@@ -139,7 +139,7 @@ Partial Public Class WizardHostForm
                Not RadioButtonLegalIndexingNoLegals.Checked AndAlso
                Not RadioButtonLegalIndexingNoCitiesOrSubdivisions.Checked Then
                 e.Valid = False
-                e.ErrorText = "Please select the legal indexing type."
+                e.ErrorText = _AppendErrorText(e.ErrorText, "Please select the legal indexing type.")
             End If
         End If
 
@@ -192,7 +192,8 @@ Partial Public Class WizardHostForm
 
         ' An existing mapping blocks a new one only when it has a real target (Field is not 0) and
         ' the chosen target takes a single source.
-        If mappedField.MappedMelriBexField IsNot Nothing AndAlso
+        If mappedField IsNot Nothing AndAlso selectedField IsNot Nothing AndAlso
+           mappedField.MappedMelriBexField IsNot Nothing AndAlso
            (mappedField.MappedMelriBexField.Field <> 0 AndAlso Not selectedField.AllowMappingFromMultipleSourceFields) Then
             MessageBox.Show(Me, "This field is already mapped.", "Unable to Map Field", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         ElseIf mappedField IsNot Nothing AndAlso selectedField IsNot Nothing Then
@@ -226,7 +227,7 @@ Partial Public Class WizardHostForm
             GridViewFileFields.MoveLast()
             ' Focus moves to the next source row, for example handle 2 moves to 3, so fields can
             ' be mapped one after another.
-            GridViewFileFields.FocusedRowHandle = If(rowHandle < GridViewFileFields.RowCount, rowHandle + 1, rowHandle)
+            GridViewFileFields.FocusedRowHandle = If(rowHandle < GridViewFileFields.RowCount - 1, rowHandle + 1, rowHandle)
             GridViewFileFields.BestFitColumns()
         Else
             MessageBox.Show(Me, "Please select a field from both sides.", "Unable to Map Field", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -238,9 +239,11 @@ Partial Public Class WizardHostForm
         Dim mappedField As DataIntegrationWizardMappedField = CType(GridViewFileFields.GetRow(rowHandle), DataIntegrationWizardMappedField)
 
         Dim melriBexFields As List(Of MelriBexField) = CType(GridControlMelriBexFields.DataSource, List(Of MelriBexField))
-        ' The unmapped target goes back into the available list, and the list is sorted again by
-        ' FieldName.
-        melriBexFields.Add(mappedField.MappedMelriBexField)
+        ' A real single-source target goes back into the available list, and the list is sorted
+        ' again by FieldName.
+        If mappedField.MappedMelriBexField.Field <> 0 AndAlso Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
+            melriBexFields.Add(mappedField.MappedMelriBexField)
+        End If
         GridControlMelriBexFields.DataSource = melriBexFields.OrderBy(Function(field) field.FieldName).ToList()
         GridViewMelriBexFields.BestFitColumns()
         GridViewMelriBexFields.MoveFirst()
@@ -255,10 +258,10 @@ Partial Public Class WizardHostForm
 
     Private Sub GridViewFileFields_FocusedRowChanged(sender As Object, e As FocusedRowChangedEventArgs) Handles GridViewFileFields.FocusedRowChanged
         Dim mappedField As DataIntegrationWizardMappedField = CType(GridViewFileFields.GetRow(e.FocusedRowHandle), DataIntegrationWizardMappedField)
-        ' Map is available only for rows with no mapping object, and Unmap only for rows that have
-        ' one.
-        ButtonMapFields.Enabled = mappedField.MappedMelriBexField Is Nothing
-        ButtonUnmapField.Enabled = mappedField.MappedMelriBexField IsNot Nothing
+        ' Map is available only for rows with no real target (no mapping object or Field 0), and
+        ' Unmap only for rows that have one.
+        ButtonMapFields.Enabled = mappedField.MappedMelriBexField Is Nothing OrElse mappedField.MappedMelriBexField.Field = 0
+        ButtonUnmapField.Enabled = mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> 0
     End Sub
 
     Private Sub ButtonResetFieldMappings_Click(sender As Object, e As EventArgs) Handles ButtonResetFieldMappings.Click
@@ -273,7 +276,8 @@ Partial Public Class WizardHostForm
             For Each mappedField As DataIntegrationWizardMappedField In PersistedData.MappedFieldSettings.MappedFields
                 ' Placeholders with Field 0 are skipped so they are not added to the target list
                 ' as entries.
-                If mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> 0 Then
+                If mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> 0 AndAlso
+                   Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
                     melriBexFields.Add(mappedField.MappedMelriBexField)
                 End If
             Next
@@ -346,8 +350,8 @@ Partial Public Class WizardHostForm
                 ' Button state is refreshed here because loading can change the focused row's
                 ' mapping without moving focus, so FocusedRowChanged may not fire.
                 Dim focusedField As DataIntegrationWizardMappedField = CType(GridViewFileFields.GetRow(GridViewFileFields.FocusedRowHandle), DataIntegrationWizardMappedField)
-                ButtonMapFields.Enabled = focusedField.MappedMelriBexField Is Nothing
-                ButtonUnmapField.Enabled = focusedField.MappedMelriBexField IsNot Nothing
+                ButtonMapFields.Enabled = focusedField.MappedMelriBexField Is Nothing OrElse focusedField.MappedMelriBexField.Field = 0
+                ButtonUnmapField.Enabled = focusedField.MappedMelriBexField IsNot Nothing AndAlso focusedField.MappedMelriBexField.Field <> 0
             End If
         End If
     End Sub
@@ -381,19 +385,21 @@ Partial Public Class WizardHostForm
         Dim rowHandle As Integer = GridViewFileFields.FocusedRowHandle
         Dim mappedField As DataIntegrationWizardMappedField = CType(GridViewFileFields.GetRow(rowHandle), DataIntegrationWizardMappedField)
 
-        ' Only a row that has a mapping is changed. Its target is copied back into the available
-        ' list before the row is cleared.
+        ' Only a row that has a mapping is changed. A real single-source target is copied back
+        ' into the available list before the row is cleared.
         If mappedField.MappedMelriBexField IsNot Nothing Then
             Dim melriBexFields As List(Of MelriBexField) = CType(GridControlMelriBexFields.DataSource, List(Of MelriBexField))
-            melriBexFields.Add(New MelriBexField() With {
-                .Field = mappedField.MappedMelriBexField.Field,
-                .DataType = mappedField.MappedMelriBexField.DataType,
-                .MaxLength = mappedField.MappedMelriBexField.MaxLength,
-                .TableName = mappedField.MappedMelriBexField.TableName,
-                .MelriBexFieldName = mappedField.MappedMelriBexField.MelriBexFieldName,
-                .FieldName = mappedField.MappedMelriBexField.FieldName,
-                .PropertyFieldName = mappedField.MappedMelriBexField.PropertyFieldName
-            })
+            If mappedField.MappedMelriBexField.Field <> 0 AndAlso Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
+                melriBexFields.Add(New MelriBexField() With {
+                    .Field = mappedField.MappedMelriBexField.Field,
+                    .DataType = mappedField.MappedMelriBexField.DataType,
+                    .MaxLength = mappedField.MappedMelriBexField.MaxLength,
+                    .TableName = mappedField.MappedMelriBexField.TableName,
+                    .MelriBexFieldName = mappedField.MappedMelriBexField.MelriBexFieldName,
+                    .FieldName = mappedField.MappedMelriBexField.FieldName,
+                    .PropertyFieldName = mappedField.MappedMelriBexField.PropertyFieldName
+                })
+            End If
             GridControlMelriBexFields.DataSource = melriBexFields.OrderBy(Function(item) item.FieldName).ToList()
             GridViewMelriBexFields.BestFitColumns()
             GridViewMelriBexFields.Focus()
