@@ -362,7 +362,7 @@ Partial Public Class WizardHostForm
 
 
                                 If nameField Is Nothing Then
-                                    MessageBox.Show(Me, "Subdivision Name must be mapped in order to process the Subdivision Import file. Please go back and map the name field before processing.", event_source, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    Me.Invoke(New MethodInvoker(Sub() MessageBox.Show(Me, "Subdivision Name must be mapped in order to process the Subdivision Import file. Please go back and map the name field before processing.", event_source, MessageBoxButtons.OK, MessageBoxIcon.Error)))
                                 Else
 
                                     ' Only the name column is listed here, even when a code column
