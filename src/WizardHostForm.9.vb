@@ -148,9 +148,10 @@ Partial Public Class WizardHostForm
 
         Using dataFileReader = New StreamReader(PersistedData.SharedSettingsPage1.DataFile)
             ' i starts at 0 and is raised once inside the loop, so exactly one line is read. An
-            ' empty file makes ReadLine return Nothing, and the Split that follows then throws.
+            ' empty file makes ReadLine return Nothing, and no field is added.
             While i < 1
                 currentLine = dataFileReader.ReadLine()
+                If currentLine Is Nothing Then Exit While
 
                 ' This is a plain Split, so a delimiter inside a quoted header value also splits
                 ' that value into two fields.
@@ -364,6 +365,7 @@ Partial Public Class WizardHostForm
 
             If insertedId > 0 Then
                 ComboBoxInstrument.SelectedValue = insertedId
+                PersistedData.SharedSettingsPage1.InstrumentId = insertedId
             Else
                 MessageBox.Show(Me, $"Unable to add instrument: {ComboBoxInstrument.Text}. Please check your database connection.", "Cannot Add Instrument", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If

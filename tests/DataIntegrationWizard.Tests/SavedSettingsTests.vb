@@ -66,4 +66,17 @@ Public Class SavedSettingsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SettingsPage_ATypedNewInstrumentIsAddedAndBecomesTheDefault()
+        Using wizard As New WizardFormHarness(folder)
+            wizard.UseDatabase(store)
+            ' As typing a name that is not in the list leaves it: no item selected.
+            wizard.Control(Of ComboBox)("ComboBoxInstrument").SelectedIndex = -1
+            wizard.Control(Of ComboBox)("ComboBoxInstrument").Text = "Easement"
+            wizard.Invoke("_PersistSharedSettingsPage1")
+            Dim added = New DocuPro.Services.InstrumentService(store.ConnectionString).GetInstrumentByName("Easement")
+            Assert.Equal(added.InstrumentId, CType(wizard.Member("PersistedData"), DataIntegrationWizardSettings).SharedSettingsPage1.InstrumentId)
+        End Using
+    End Sub
+
 End Class
