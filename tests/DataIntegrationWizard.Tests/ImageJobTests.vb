@@ -9,7 +9,7 @@ Imports DocuPro.Common.POCO
 Imports DocuPro.Services
 
 ''' <summary>
-''' The Images Only jobs on a folder of generated TIFF files, each joined as WizardHostForm.5 joins
+''' The Images Only jobs on a folder of generated TIFF files, each joined as WizardHostForm.BackgroundWorker joins
 ''' them. Document numbers carry a prefix of their own, because the seed's resource_path is relative
 ''' and every run copies its images below the same test program folder.
 ''' </summary>

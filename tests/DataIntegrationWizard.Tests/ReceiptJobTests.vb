@@ -8,7 +8,7 @@ Imports DocuPro.Services
 Imports DocuPro.Services.Store
 
 ''' <summary>
-''' Step 1 "Create Receipts from Documents": the form's receipt loops (WizardHostForm.10.vb
+''' Step 1 "Create Receipts from Documents": the form's receipt loops (WizardHostForm.ReceiptAndDataJobs.vb
 ''' _AnalyzeReceiptFile, _ValidateReceiptFile, _ProcessReceiptFile) run over a data file, then the
 ''' store and the report files are read.
 ''' </summary>
