@@ -448,10 +448,10 @@ Partial Public Class WizardHostForm
                     ' Kept only when Field is 1, 2, 3 or 4. This test runs before any Step 1
                     ' branch, so PermanentlyDelete shows this short list whatever the Step 1
                     ' choice is.
-                    If (Not(melriBexFieldInstance.Field <> 2 AndAlso
-                        melriBexFieldInstance.Field <> 1 AndAlso
-                        melriBexFieldInstance.Field <> 3) OrElse
-                        melriBexFieldInstance.Field = 4) Then
+                    If (Not(melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Book AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.DocNumber AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Page) OrElse
+                        melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.VolCert) Then
 
                         melriBexFields.Add(melriBexFieldInstance)
                     End If
@@ -459,53 +459,53 @@ Partial Public Class WizardHostForm
                     ' Kept only when Field is 5, 33, 34, 35 or anywhere from 500 to 523. 512 is
                     ' missing from the negated list but is added back by the OrElse, so the range
                     ' has no gap.
-                    If (Not(melriBexFieldInstance.Field <> 33 AndAlso
-                        melriBexFieldInstance.Field <> 5 AndAlso
-                        melriBexFieldInstance.Field <> 34 AndAlso
-                        melriBexFieldInstance.Field <> 35 AndAlso
-                        melriBexFieldInstance.Field <> 501 AndAlso
-                        melriBexFieldInstance.Field <> 500 AndAlso
-                        melriBexFieldInstance.Field <> 502 AndAlso
-                        melriBexFieldInstance.Field <> 503 AndAlso
-                        melriBexFieldInstance.Field <> 504 AndAlso
-                        melriBexFieldInstance.Field <> 505 AndAlso
-                        melriBexFieldInstance.Field <> 506 AndAlso
-                        melriBexFieldInstance.Field <> 507 AndAlso
-                        melriBexFieldInstance.Field <> 508 AndAlso
-                        melriBexFieldInstance.Field <> 509 AndAlso
-                        melriBexFieldInstance.Field <> 510 AndAlso
-                        melriBexFieldInstance.Field <> 511 AndAlso
-                        melriBexFieldInstance.Field <> 523 AndAlso
-                        melriBexFieldInstance.Field <> 513 AndAlso
-                        melriBexFieldInstance.Field <> 514 AndAlso
-                        melriBexFieldInstance.Field <> 515 AndAlso
-                        melriBexFieldInstance.Field <> 516 AndAlso
-                        melriBexFieldInstance.Field <> 517 AndAlso
-                        melriBexFieldInstance.Field <> 518 AndAlso
-                        melriBexFieldInstance.Field <> 519 AndAlso
-                        melriBexFieldInstance.Field <> 520 AndAlso
-                        melriBexFieldInstance.Field <> 521 AndAlso
-                        melriBexFieldInstance.Field <> 522) OrElse
-                        melriBexFieldInstance.Field = 512) Then
+                    If (Not(melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.InstrumentCode AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.InstrumentName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.BookTypeID AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.InstrumentId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CanRelease AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.IsDocumentType AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Restricted AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Active AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowMainTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowFeeTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowRelatingTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowLegalsTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowExtendedTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowAssessorTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowCollateralTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Doclabel AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.LienSearch AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SalesReport AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ERecord AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.MortgageRegistration AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.PT55 AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.HasLabelsDefined AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ExportToiDoc AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowBirthTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowDeathTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowBusinessRegistrationTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowNotesTab) OrElse
+                        melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.DocumentLabel2) Then
 
                         melriBexFields.Add(melriBexFieldInstance)
                     End If
 
                 ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.CitiesImport Then
-                    If melriBexFieldInstance.Field = 36 OrElse melriBexFieldInstance.Field = 37 Then
+                    If melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.CityId OrElse melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.CityName Then
                         melriBexFields.Add(melriBexFieldInstance)
                     End If
                 ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.SubdivisionsImport Then
 
                     ' Kept only when Field is 9, 10, 11, 13, 39, 40, 41 or 1400.
-                    If (Not(melriBexFieldInstance.Field <> 13 AndAlso
-                        melriBexFieldInstance.Field <> 39 AndAlso
-                        melriBexFieldInstance.Field <> 41 AndAlso
-                        melriBexFieldInstance.Field <> 10 AndAlso
-                        melriBexFieldInstance.Field <> 11 AndAlso
-                        melriBexFieldInstance.Field <> 9 AndAlso
-                        melriBexFieldInstance.Field <> 40) OrElse
-                        melriBexFieldInstance.Field = 1400) Then
+                    If (Not(melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SubdivisionName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SubdivisionCode AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SubdivisionDescription AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Township AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Range AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Section AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Condo) OrElse
+                        melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.SubdivisionNotes) Then
 
                         ' FieldName holds the enum description here. Replace strips these prefixes
                         ' anywhere in the text, not only at the start. This changes only the
@@ -517,99 +517,99 @@ Partial Public Class WizardHostForm
                     End If
                 ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.TRSImport Then
                     ' Kept only when Field is 9, 10, 11, 200, 201 or 202.
-                    If (Not(melriBexFieldInstance.Field <> 10 AndAlso
-                        melriBexFieldInstance.Field <> 201 AndAlso
-                        melriBexFieldInstance.Field <> 11 AndAlso
-                        melriBexFieldInstance.Field <> 202 AndAlso
-                        melriBexFieldInstance.Field <> 9) OrElse
-                        melriBexFieldInstance.Field = 200) Then
+                    If (Not(melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Township AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.TownshipDirection AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Range AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.RangeDirection AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Section) OrElse
+                        melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.TRSId) Then
                         melriBexFields.Add(melriBexFieldInstance)
                     End If
                 ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.CustomerImport Then
                     ' Kept only when Field is 300 through 310.
-                    If (Not(melriBexFieldInstance.Field <> 300 AndAlso
-                        melriBexFieldInstance.Field <> 301 AndAlso
-                        melriBexFieldInstance.Field <> 302 AndAlso
-                        melriBexFieldInstance.Field <> 303 AndAlso
-                        melriBexFieldInstance.Field <> 304 AndAlso
-                        melriBexFieldInstance.Field <> 310 AndAlso
-                        melriBexFieldInstance.Field <> 305 AndAlso
-                        melriBexFieldInstance.Field <> 306 AndAlso
-                        melriBexFieldInstance.Field <> 307 AndAlso
-                        melriBexFieldInstance.Field <> 308) OrElse
-                        melriBexFieldInstance.Field = 309) Then
+                    If (Not(melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerAddress1 AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerAddress2 AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerCity AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerCityStateZip AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerState AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerZip AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerPhone AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerFax) OrElse
+                        melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.CustomerActiveFlag) Then
                         melriBexFields.Add(melriBexFieldInstance)
                     End If
                 ElseIf PersistedData.Step1Choice = DataIntegrationWizardStep1Choice.CreateReceipsFromDocuments Then
                     ' Kept only when Field is 1, 5, 33, 301 or 1000.
-                    If (Not(melriBexFieldInstance.Field <> 1 AndAlso
-                        melriBexFieldInstance.Field <> 301 AndAlso
-                        melriBexFieldInstance.Field <> 5 AndAlso
-                        melriBexFieldInstance.Field <> 33) OrElse
-                        melriBexFieldInstance.Field = 1000) Then
+                    If (Not(melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.DocNumber AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.InstrumentName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.InstrumentCode) OrElse
+                        melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.ChargeTotal) Then
                         melriBexFields.Add(melriBexFieldInstance)
                     End If
                 Else
                     ' This is the default list. Every field shows unless it is named in this chain
                     ' or is 906. An enum member added later appears here unless it is added to the
                     ' chain.
-                    If (melriBexFieldInstance.Field <> 201 AndAlso
-                        melriBexFieldInstance.Field <> 202 AndAlso
-                        melriBexFieldInstance.Field <> 200 AndAlso
-                        melriBexFieldInstance.Field <> 41 AndAlso
-                        melriBexFieldInstance.Field <> 40 AndAlso
-                        melriBexFieldInstance.Field <> 37 AndAlso
-                        melriBexFieldInstance.Field <> 34 AndAlso
-                        melriBexFieldInstance.Field <> 300 AndAlso
-                        melriBexFieldInstance.Field <> 302 AndAlso
-                        melriBexFieldInstance.Field <> 303 AndAlso
-                        melriBexFieldInstance.Field <> 304 AndAlso
-                        melriBexFieldInstance.Field <> 305 AndAlso
-                        melriBexFieldInstance.Field <> 306 AndAlso
-                        melriBexFieldInstance.Field <> 307 AndAlso
-                        melriBexFieldInstance.Field <> 308 AndAlso
-                        melriBexFieldInstance.Field <> 309 AndAlso
-                        melriBexFieldInstance.Field <> 310 AndAlso
-                        melriBexFieldInstance.Field <> 501 AndAlso
-                        melriBexFieldInstance.Field <> 500 AndAlso
-                        melriBexFieldInstance.Field <> 502 AndAlso
-                        melriBexFieldInstance.Field <> 503 AndAlso
-                        melriBexFieldInstance.Field <> 504 AndAlso
-                        melriBexFieldInstance.Field <> 505 AndAlso
-                        melriBexFieldInstance.Field <> 506 AndAlso
-                        melriBexFieldInstance.Field <> 507 AndAlso
-                        melriBexFieldInstance.Field <> 508 AndAlso
-                        melriBexFieldInstance.Field <> 509 AndAlso
-                        melriBexFieldInstance.Field <> 510 AndAlso
-                        melriBexFieldInstance.Field <> 511 AndAlso
-                        melriBexFieldInstance.Field <> 523 AndAlso
-                        melriBexFieldInstance.Field <> 513 AndAlso
-                        melriBexFieldInstance.Field <> 514 AndAlso
-                        melriBexFieldInstance.Field <> 515 AndAlso
-                        melriBexFieldInstance.Field <> 517 AndAlso
-                        melriBexFieldInstance.Field <> 518 AndAlso
-                        melriBexFieldInstance.Field <> 519 AndAlso
-                        melriBexFieldInstance.Field <> 520 AndAlso
-                        melriBexFieldInstance.Field <> 521 AndAlso
-                        melriBexFieldInstance.Field <> 522 AndAlso
-                        melriBexFieldInstance.Field <> 512 AndAlso
-                        melriBexFieldInstance.Field <> 1000 AndAlso
-                        melriBexFieldInstance.Field <> 36 AndAlso
-                        melriBexFieldInstance.Field <> 600 AndAlso
-                        melriBexFieldInstance.Field <> 29 AndAlso
-                        melriBexFieldInstance.Field <> 35 AndAlso
-                        melriBexFieldInstance.Field <> 39 AndAlso
-                        melriBexFieldInstance.Field <> 38 AndAlso
-                        melriBexFieldInstance.Field <> 409 AndAlso
-                        melriBexFieldInstance.Field <> 310 AndAlso
-                        melriBexFieldInstance.Field <> 1500 AndAlso
-                        melriBexFieldInstance.Field <> 1501 AndAlso
-                        melriBexFieldInstance.Field <> 1502 AndAlso
-                        melriBexFieldInstance.Field <> 1503 AndAlso
-                        melriBexFieldInstance.Field <> 903) AndAlso
-                        Not melriBexFieldInstance.Field = 906 Then
+                    If (melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.TownshipDirection AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.RangeDirection AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.TRSId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SubdivisionDescription AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Condo AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CityName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.BookTypeID AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerAddress1 AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerAddress2 AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerCity AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerState AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerZip AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerPhone AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerFax AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerActiveFlag AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerCityStateZip AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CanRelease AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.IsDocumentType AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Restricted AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Active AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowMainTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowFeeTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowRelatingTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowLegalsTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowExtendedTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowAssessorTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowCollateralTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Doclabel AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.LienSearch AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SalesReport AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ERecord AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.MortgageRegistration AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.HasLabelsDefined AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ExportToiDoc AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowBirthTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowDeathTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowBusinessRegistrationTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ShowNotesTab AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.DocumentLabel2 AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ChargeTotal AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CityId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.DocID AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ImagePath AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.InstrumentId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SubdivisionCode AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.SubdivisionId AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.ReturnCityStateZip AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.CustomerCityStateZip AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.MapName AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.Pages AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.PTAcres AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.PTDistrict AndAlso
+                        melriBexFieldInstance.Field <> DataIntegrationWizardMelriBexFields.GrantorCityStateZip) AndAlso
+                        Not melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.GranteeCityStateZip Then
 
-                        If melriBexFieldInstance.Field = 600 AndAlso
+                        If melriBexFieldInstance.Field = DataIntegrationWizardMelriBexFields.DocID AndAlso
                             Not PersistedData.Step2Choice = DataIntegrationWizardStep2Choice.CreateNew Then
                             melriBexFields.Add(melriBexFieldInstance)
                         Else

@@ -194,7 +194,7 @@ Partial Public Class WizardHostForm
         ' the chosen target takes a single source.
         If mappedField IsNot Nothing AndAlso selectedField IsNot Nothing AndAlso
            mappedField.MappedMelriBexField IsNot Nothing AndAlso
-           (mappedField.MappedMelriBexField.Field <> 0 AndAlso Not selectedField.AllowMappingFromMultipleSourceFields) Then
+           (mappedField.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None AndAlso Not selectedField.AllowMappingFromMultipleSourceFields) Then
             MessageBox.Show(Me, "This field is already mapped.", "Unable to Map Field", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         ElseIf mappedField IsNot Nothing AndAlso selectedField IsNot Nothing Then
             ' The mapping gets its own copy, so removing the selected entry from the target list
@@ -241,7 +241,7 @@ Partial Public Class WizardHostForm
         Dim melriBexFields As List(Of MelriBexField) = CType(GridControlMelriBexFields.DataSource, List(Of MelriBexField))
         ' A real single-source target goes back into the available list, and the list is sorted
         ' again by FieldName.
-        If mappedField.MappedMelriBexField.Field <> 0 AndAlso Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
+        If mappedField.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None AndAlso Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
             melriBexFields.Add(mappedField.MappedMelriBexField)
         End If
         GridControlMelriBexFields.DataSource = melriBexFields.OrderBy(Function(field) field.FieldName).ToList()
@@ -260,8 +260,8 @@ Partial Public Class WizardHostForm
         Dim mappedField As DataIntegrationWizardMappedField = CType(GridViewFileFields.GetRow(e.FocusedRowHandle), DataIntegrationWizardMappedField)
         ' Map is available only for rows with no real target (no mapping object or Field 0), and
         ' Unmap only for rows that have one.
-        ButtonMapFields.Enabled = mappedField.MappedMelriBexField Is Nothing OrElse mappedField.MappedMelriBexField.Field = 0
-        ButtonUnmapField.Enabled = mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> 0
+        ButtonMapFields.Enabled = mappedField.MappedMelriBexField Is Nothing OrElse mappedField.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.None
+        ButtonUnmapField.Enabled = mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None
     End Sub
 
     Private Sub ButtonResetFieldMappings_Click(sender As Object, e As EventArgs) Handles ButtonResetFieldMappings.Click
@@ -276,7 +276,7 @@ Partial Public Class WizardHostForm
             For Each mappedField As DataIntegrationWizardMappedField In PersistedData.MappedFieldSettings.MappedFields
                 ' Placeholders with Field 0 are skipped so they are not added to the target list
                 ' as entries.
-                If mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> 0 AndAlso
+                If mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None AndAlso
                    Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
                     melriBexFields.Add(mappedField.MappedMelriBexField)
                 End If
@@ -350,8 +350,8 @@ Partial Public Class WizardHostForm
                 ' Button state is refreshed here because loading can change the focused row's
                 ' mapping without moving focus, so FocusedRowChanged may not fire.
                 Dim focusedField As DataIntegrationWizardMappedField = CType(GridViewFileFields.GetRow(GridViewFileFields.FocusedRowHandle), DataIntegrationWizardMappedField)
-                ButtonMapFields.Enabled = focusedField.MappedMelriBexField Is Nothing OrElse focusedField.MappedMelriBexField.Field = 0
-                ButtonUnmapField.Enabled = focusedField.MappedMelriBexField IsNot Nothing AndAlso focusedField.MappedMelriBexField.Field <> 0
+                ButtonMapFields.Enabled = focusedField.MappedMelriBexField Is Nothing OrElse focusedField.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.None
+                ButtonUnmapField.Enabled = focusedField.MappedMelriBexField IsNot Nothing AndAlso focusedField.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None
             End If
         End If
     End Sub
@@ -389,7 +389,7 @@ Partial Public Class WizardHostForm
         ' into the available list before the row is cleared.
         If mappedField.MappedMelriBexField IsNot Nothing Then
             Dim melriBexFields As List(Of MelriBexField) = CType(GridControlMelriBexFields.DataSource, List(Of MelriBexField))
-            If mappedField.MappedMelriBexField.Field <> 0 AndAlso Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
+            If mappedField.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None AndAlso Not mappedField.MappedMelriBexField.AllowMappingFromMultipleSourceFields Then
                 melriBexFields.Add(New MelriBexField() With {
                     .Field = mappedField.MappedMelriBexField.Field,
                     .DataType = mappedField.MappedMelriBexField.DataType,
@@ -477,7 +477,7 @@ Partial Public Class WizardHostForm
             Dim mappedFields = PersistedData.MappedFieldSettings.MappedFields
             ' At least one source field must have a real target. Placeholders with Field 0 do not
             ' count.
-            If Not mappedFields.Any(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field <> 0) Then
+            If Not mappedFields.Any(Function(item) item.MappedMelriBexField IsNot Nothing AndAlso item.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None) Then
                 e.Valid = False
                 e.ErrorText = "At least one field must be mapped to continue."
             End If

@@ -165,7 +165,7 @@ Namespace Core
                     Dim record As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
                     For Each mappedField In persistedData.MappedFieldSettings.MappedFields
-                        If mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> 0 Then
+                        If mappedField.MappedMelriBexField IsNot Nothing AndAlso mappedField.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.None Then
                             Dim sharedFileFieldName = mappedField.FileFieldName
 
                             If headerIndexMap.ContainsKey(sharedFileFieldName) Then
@@ -722,7 +722,7 @@ Namespace Core
                             Return result
                         End If
 
-                        If mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field <> 0 Then
+                        If mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.None Then
                             Dim fileFieldName = mf.FileFieldName
                             Dim melriBexField = CType(mf.MappedMelriBexField.Field, DataIntegrationWizardMelriBexFields)
 
@@ -1157,7 +1157,7 @@ Namespace Core
             ' by truncation and optional upper-casing.
             Dim record As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             For Each mf In persistedData.MappedFieldSettings.MappedFields
-                If mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field <> 0 Then
+                If mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field <> DataIntegrationWizardMelriBexFields.None Then
                     Dim fileFieldName = mf.FileFieldName
                     If headerIndexMap.ContainsKey(fileFieldName) Then
                         Dim index = headerIndexMap(fileFieldName)

@@ -26,8 +26,8 @@ Namespace POCO
             IsValid = True
             ' SingleOrDefault gives Nothing when the field is unmapped and throws if it is mapped
             ' more than once.
-            BirthGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1107).SingleOrDefault()
-            DeathGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1205).SingleOrDefault()
+            BirthGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.BirthGender).SingleOrDefault()
+            DeathGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.DeathGender).SingleOrDefault()
         End Sub
         Public Sub ValidateFieldValues(lineParts() As String, dataFileLineNumber As Integer)
             LineNumber = dataFileLineNumber

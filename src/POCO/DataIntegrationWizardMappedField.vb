@@ -30,7 +30,7 @@ Namespace POCO
             Get
                 Dim result As String = String.Empty
                 ' Field 0 also counts as unmapped and gives an empty name.
-                If Me.MappedMelriBexField IsNot Nothing AndAlso Me.MappedMelriBexField.Field <> 0 Then
+                If Me.MappedMelriBexField IsNot Nothing AndAlso Me.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None Then
                     result = EnumHelpers.GetEnumDescription(CType(CType(Me.MappedMelriBexField.Field, Enums.DataIntegrationWizardMelriBexFields), [Enum]))
                 End If
                 Return result

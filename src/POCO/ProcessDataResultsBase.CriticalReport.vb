@@ -36,10 +36,10 @@ Partial Public Class ProcessDataResultsBase
         ' SingleOrDefault throws if more than one mapped field points at field 1107, so a
         ' duplicate mapping stops the report before any file is written. No mapping gives Nothing,
         ' and the birth-record section is then left out.
-        Dim bornMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1107)
+        Dim bornMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.BirthGender)
         ' The same single-mapping rule applies to field 1205. If it is missing, the death-record
         ' section is skipped even when skipped death records exist.
-        Dim diedMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1205)
+        Dim diedMappedField = Me.UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.DeathGender)
         Dim hasBornField As Boolean = bornMappedField IsNot Nothing
         Dim hasDiedField As Boolean = diedMappedField IsNot Nothing
 
