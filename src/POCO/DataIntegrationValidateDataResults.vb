@@ -757,8 +757,8 @@ Namespace POCO
             ' The birth and death sections appear only when a mapped field carries these codes,
             ' whatever records the file holds. Two mappings with the same code would make
             ' SingleOrDefault throw.
-            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1107)
-            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1205)
+            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DocuProField.BirthGender)
+            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DocuProField.DeathGender)
             Dim hasBirthRecords As Boolean = (birthField IsNot Nothing)
             Dim hasDeathRecords As Boolean = (deathField IsNot Nothing)
 
@@ -1022,11 +1022,11 @@ Namespace POCO
 
             ' PT55 lines appear only when a mapped field carries this code, the same rule as for
             ' birth and death.
-            Dim ptField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 516)
+            Dim ptField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DocuProField.PT55)
             Dim hasPTRecords As Boolean = (ptField IsNot Nothing)
 
-            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1107)
-            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = 1205)
+            Dim birthField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DocuProField.BirthGender)
+            Dim deathField As DataIntegrationWizardMappedField = UserSettings.MappedFieldSettings.MappedFields.SingleOrDefault(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = DocuProField.DeathGender)
             Dim hasBirthRecords As Boolean = (birthField IsNot Nothing)
             Dim hasDeathRecords As Boolean = (deathField IsNot Nothing)
 

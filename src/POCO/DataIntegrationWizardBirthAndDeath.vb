@@ -24,8 +24,8 @@ Namespace POCO
             ShouldSkip = False
             ' SingleOrDefault returns Nothing when no mapped field has code 1107, and throws if
             ' two or more do.
-            BirthGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso CInt(mf.MappedMelriBexField.Field) = 1107).SingleOrDefault()
-            DeathGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso CInt(mf.MappedMelriBexField.Field) = 1205).SingleOrDefault()
+            BirthGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.BirthGender).SingleOrDefault()
+            DeathGenderField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = Enums.DataIntegrationWizardMelriBexFields.DeathGender).SingleOrDefault()
         End Sub
 
         Public Sub ValidateFieldValues(lineParts() As String, dataFileLineNumber As Integer)

@@ -814,7 +814,7 @@ Public Class DataIntegrationWizardDocument
             ' The party sort order was potentially set to 0.  this value is invalid and is caused
             ' by a number-string conversion that failed, resulting in value to default to 0.
             fieldValue = String.Empty
-        ElseIf (mappedField.MappedMelriBexField.Field = 1107 OrElse mappedField.MappedMelriBexField.Field = 1205) Then ' Gender (dic field)
+        ElseIf (mappedField.MappedMelriBexField.Field = MelriBexFields.BirthGender OrElse mappedField.MappedMelriBexField.Field = MelriBexFields.DeathGender) Then ' Gender (dic field)
             ' Only "f" and "m", in any case, are expanded; every other value is kept as it is.
             If (fieldValue.Trim().Equals("f", StringComparison.OrdinalIgnoreCase)) Then
                 fieldValue = "female"
