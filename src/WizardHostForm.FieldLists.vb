@@ -43,7 +43,7 @@ Partial Public Class WizardHostForm
     ''' matches case-sensitively, so ".XML" stays. Example: "Field_Mappings_Deeds.xml" gives
     ''' "Deeds".
     ''' </summary>
-    Private Function _GetGetFieldMappingNameFromFile(filename As String) As String
+    Private Function _GetFieldMappingNameFromFile(filename As String) As String
         Dim retVal As String = filename.Replace(field_mappings_prefix, String.Empty) _
                                        .Replace(".xml", String.Empty)
 

@@ -420,7 +420,7 @@ Partial Public Class WizardHostForm
             ' Each file matching the prefix adds one entry, in the order the directory listing
             ' returns them.
             For Each settingFile As FileInfo In dataDirectoryInfo.GetFiles(String.Format("{0}*", field_mappings_prefix))
-                settingSuffix = _GetGetFieldMappingNameFromFile(settingFile.Name)
+                settingSuffix = _GetFieldMappingNameFromFile(settingFile.Name)
                 ComboBoxSavedFieldMappings.Items.Add(settingSuffix)
             Next
         End If

@@ -320,7 +320,7 @@ Partial Public Class WizardHostForm
                 ' Only files with the mapping prefix are scanned. Names compare without regard to
                 ' case, and the first match wins because of the Exit For below.
                 For Each mappingFile As FileInfo In dataDirectoryInfo.GetFiles($"{field_mappings_prefix}*")
-                    Dim mappingName As String = _GetGetFieldMappingNameFromFile(mappingFile.Name)
+                    Dim mappingName As String = _GetFieldMappingNameFromFile(mappingFile.Name)
                     If mappingName.Equals(ComboBoxSavedFieldMappings.Text, StringComparison.OrdinalIgnoreCase) Then
                         Dim xml As String = File.ReadAllText(mappingFile.FullName)
                         Dim loadedSettings As MappedFieldSettings
