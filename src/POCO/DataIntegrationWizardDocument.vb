@@ -993,9 +993,9 @@ Public Class DataIntegrationWizardDocument
                     If (_newGrantor Is Nothing) Then
                         ' Each party is created once per line, from its own mapped column. The
                         ' party holder is only made when that column is non-blank.
-                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault
-                        If (mappedInstrumentTypeField IsNot Nothing) Then
-                            Dim partyName = lineParts(mappedInstrumentTypeField.FieldIndex).Trim
+                        Dim mappedGrantorField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault
+                        If (mappedGrantorField IsNot Nothing) Then
+                            Dim partyName = lineParts(mappedGrantorField.FieldIndex).Trim
                             If (Not String.IsNullOrWhiteSpace(partyName)) Then
                                 _newGrantor = New DataIntegrationWizardParty(partyName, PartyTypes.Grantor, UserSettings)
                                 _newGrantor.Party = New PartyEntity With {.PartyType = PartyTypes.Grantor}
@@ -1005,9 +1005,9 @@ Public Class DataIntegrationWizardDocument
                     End If
                 ElseIf (mappedField.MappedMelriBexField.Field = MelriBexFields.Grantee) Then
                     If (_newGrantee Is Nothing) Then
-                        Dim mappedInstrumentTypeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantee).SingleOrDefault
-                        If (mappedInstrumentTypeField IsNot Nothing) Then
-                            Dim partyName = lineParts(mappedInstrumentTypeField.FieldIndex).Trim
+                        Dim mappedGranteeField = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantee).SingleOrDefault
+                        If (mappedGranteeField IsNot Nothing) Then
+                            Dim partyName = lineParts(mappedGranteeField.FieldIndex).Trim
                             If (Not String.IsNullOrWhiteSpace(partyName)) Then
                                 _newGrantee = New DataIntegrationWizardParty(partyName, PartyTypes.Grantee, UserSettings)
                                 _newGrantee.Party = New PartyEntity With {.PartyType = PartyTypes.Grantee}
