@@ -133,10 +133,10 @@ Partial Public Class DataIntegrationProcessDataResults
         End If
         ' The same ExistingCities and ExistingSubdivisions list instances are passed to every new
         ' document.
-        Dim docx As New DataIntegrationWizardDocument(documentNumber, Me.UserSettings, Me.ConnectionString, Me.ExistingCities, Me.ExistingSubdivisions)
-        Me.Documents.Add(docx)
-        docx.ParseFieldValues(fieldValues, lineNumber)
-        If saveDocumentAfterProcessing AndAlso docx.ShouldCreate Then docx.SaveToDatabase()
+        Dim newDocument As New DataIntegrationWizardDocument(documentNumber, Me.UserSettings, Me.ConnectionString, Me.ExistingCities, Me.ExistingSubdivisions)
+        Me.Documents.Add(newDocument)
+        newDocument.ParseFieldValues(fieldValues, lineNumber)
+        If saveDocumentAfterProcessing AndAlso newDocument.ShouldCreate Then newDocument.SaveToDatabase()
       End If
     End If
   End Sub
