@@ -103,8 +103,8 @@ Public Class DataIntegrationWizardDocument
         _ResourcePath = utilitiesService.GetOption(New OptionCriteria("resource_path")).TrimEnd({"\"c})
         ' A missing or non-numeric option becomes 0, and 0 turns off the zero padding in
         ' _PreProcessField.
-        _MinimumTownshipDigits = CInt(If(IsNumeric(minimumTownshipDigitsStr), CInt(minimumTownshipDigitsStr), 0))
-        _MinimumRangeDigits = CInt(If(IsNumeric(minimumRangeDigitsStr), CInt(minimumRangeDigitsStr), 0))
+        _MinimumTownshipDigits = If(IsNumeric(minimumTownshipDigitsStr), CInt(minimumTownshipDigitsStr), 0)
+        _MinimumRangeDigits = If(IsNumeric(minimumRangeDigitsStr), CInt(minimumRangeDigitsStr), 0)
 
         DocumentEntity = New DocumentEntity()
         DocumentEntity.DocumentNumber = documentNumber
@@ -1257,9 +1257,9 @@ Public Class DataIntegrationWizardDocument
                             newValue.AppendLine(String.Format("{0}: {1}", mappedField.FileFieldName, fieldValue))
                             fieldValue = newValue.ToString()
                         End If
-                        propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToString.ToUpper, fieldValue.ToString))
+                        propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue))
                     Else
-                        propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToString.ToUpper, fieldValue.ToString))
+                        propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue))
                     End If
                 End If
 

@@ -31,7 +31,7 @@ Namespace POCO
                 Dim result As String = String.Empty
                 ' Field 0 also counts as unmapped and gives an empty name.
                 If Me.MappedMelriBexField IsNot Nothing AndAlso Me.MappedMelriBexField.Field <> Enums.DataIntegrationWizardMelriBexFields.None Then
-                    result = EnumHelpers.GetEnumDescription(CType(CType(Me.MappedMelriBexField.Field, Enums.DataIntegrationWizardMelriBexFields), [Enum]))
+                    result = EnumHelpers.GetEnumDescription(CType(Me.MappedMelriBexField.Field, Enums.DataIntegrationWizardMelriBexFields))
                 End If
                 Return result
             End Get

@@ -1648,9 +1648,9 @@ Public Class Document
                         fieldValue = stringBuilder.ToString
                     End If
 
-                    propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToString.ToUpper, fieldValue.ToString))
+                    propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue))
                 Else
-                    propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToString.ToUpper, fieldValue.ToString))
+                    propertyInfo.SetValue(entity, If(UserSettings.SharedSettingsPage1.AllCaps, fieldValue.ToUpper, fieldValue))
                 End If
 
             End If
