@@ -114,6 +114,7 @@ Public Class AnalyzeReceiptResults
 			documentReceipt.AnalyzeReceiptLine(fields, lineNumber)
 			Receipts.Add(documentReceipt)
 		Else
+			documentReceipt.AnalyzeReceiptLine(fields, lineNumber)
 		End If
 
 	End Sub

@@ -1,8 +1,8 @@
 Namespace POCO
     ''' <summary>
     ''' Validates, and on processing creates, one receipt per document of a receipt data file, then
-    ''' writes the "Validate / Process Receipt Data" reports. Later lines of a document are not read
-    ''' again, as in the receipt analysis.
+    ''' writes the "Validate / Process Receipt Data" reports. A receipt is saved at its document's
+    ''' first line, so later lines of a document are not read again.
     ''' </summary>
     Public Class ProcessReceiptResults
         Inherits ProcessReceiptsResultsBase

@@ -22,18 +22,21 @@ Public Class ReceiptJobTests
     <Fact>
     Public Sub Analyze_CountsDocumentsAndReportsDuplicateAndInvalidChargeLines()
         Dim store As New TestStore()
-        Dim settings = _Settings(store, store.WriteFile("receipts.csv", _header, "2024-1,TITLECO,125.50,Deed ", "2024-2,TITLECO,abc,Deed", "2024-1,TITLECO,125.50,Deed "),
+        Dim settings = _Settings(store, store.WriteFile("receipts.csv", _header, "2024-1,TITLECO,125.50,Deed ", "2024-2,TITLECO,abc,Deed", "2024-1,TITLECO,125.50,Deed ", "2024-1,TITLECO,12x,Deed"),
                                  DataIntegrationWizardMelriBexFields.DocNumber, DataIntegrationWizardMelriBexFields.CustomerName, DataIntegrationWizardMelriBexFields.ChargeTotal, DataIntegrationWizardMelriBexFields.InstrumentName)
         Dim results As New AnalyzeReceiptResults(store.ConnectionString, settings)
 
         _RunLoop(settings, results, AddressOf results.AnalyzeDataFileLine, Sub() results.ReportAnalyzeReceiptResults(_Args(False), _start, _start.AddMinutes(1)))
 
         Dim summary = _Report(settings, "Analyze Receipt Data - Summary_20240305143015.txt")
-        Assert.Contains("Number of lines in source file (includes header): 4", summary)
+        Assert.Contains("Number of lines in source file (includes header): 5", summary)
         Assert.Contains("Number of documents found in source files: 2", summary)
         Assert.Contains("Number of documents with Receipt data: 1", summary)
         Assert.Contains("Number of lines duplicated: 1", summary)
-        Assert.Contains($"Document Number: 2024-2{_nl}{vbTab}Total Provided: abc", _Report(settings, "Analyze Receipt Data - Critical Issues 20240305143015.txt"))
+        Dim critical = _Report(settings, "Analyze Receipt Data - Critical Issues 20240305143015.txt")
+        Assert.Contains($"Document Number: 2024-2{_nl}{vbTab}Total Provided: abc", critical)
+        ' A later line of a document is read into its receipt too.
+        Assert.Contains($"Document Number: 2024-1{_nl}{vbTab}Total Provided: 12x", critical)
         Assert.Empty(_Store(store).Receipts)
     End Sub
 
