@@ -76,7 +76,7 @@ Public Class ImageDocument
     Public Sub AnalyzeImage(fileInfo As IO.FileInfo, ByRef sourceFilesInSourceDirectory As List(Of StringValueComboBoxItem), ByRef duplicateSourceFiles As List(Of DuplicateFileListing))
         ' The lookup must run before _SetSourceAndCheckForDuplicateSourceFile, because that call
         ' adds the current file to the list and the file would then match itself.
-        Dim ItemFound = sourceFilesInSourceDirectory.SingleOrDefault(Function(item) item.DisplayText.Equals(fileInfo.Name.ToLower, StringComparison.OrdinalIgnoreCase))
+        Dim ItemFound = sourceFilesInSourceDirectory.FirstOrDefault(Function(item) item.DisplayText.Equals(fileInfo.Name.ToLower, StringComparison.OrdinalIgnoreCase))
         Dim IsDuplicatedInSource = _SetSourceAndCheckForDuplicateSourceFile(fileInfo,
                                                                             ItemFound,
                                                                             sourceFilesInSourceDirectory,
@@ -97,7 +97,7 @@ Public Class ImageDocument
     End Sub
 
     Public Sub ValidateImage(fileInfo As IO.FileInfo, ByRef sourceFilesInSourceDirectory As List(Of StringValueComboBoxItem), ByRef duplicateSourceFiles As List(Of DuplicateFileListing))
-        Dim ItemFound = sourceFilesInSourceDirectory.SingleOrDefault(Function(item) item.DisplayText.Equals(fileInfo.Name.ToLower, StringComparison.OrdinalIgnoreCase))
+        Dim ItemFound = sourceFilesInSourceDirectory.FirstOrDefault(Function(item) item.DisplayText.Equals(fileInfo.Name.ToLower, StringComparison.OrdinalIgnoreCase))
         Dim IsDuplicatedInSource = _SetSourceAndCheckForDuplicateSourceFile(fileInfo,
                                                                             ItemFound,
                                                                             sourceFilesInSourceDirectory,
