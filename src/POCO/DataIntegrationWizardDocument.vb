@@ -218,7 +218,7 @@ Public Class DataIntegrationWizardDocument
                     Dim mappedAssessorNumber = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.AssessorNumber).SingleOrDefault
                     If (mappedAssessorNumber IsNot Nothing) Then
                         Dim assessorNumber = lineParts(mappedAssessorNumber.FieldIndex).Trim
-                        DocumentEntity.AssessorNumbers.Add(New AssessorNumberEntity With {.AssessorNumber1 = assessorNumber})
+                        If (Not String.IsNullOrWhiteSpace(assessorNumber)) Then DocumentEntity.AssessorNumbers.Add(New AssessorNumberEntity With {.AssessorNumber1 = assessorNumber})
                     End If
 
                     Dim mappedGrantor = (From mf In UserSettings.MappedFieldSettings.MappedFields Where mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField.Field = MelriBexFields.Grantor).SingleOrDefault

@@ -398,14 +398,15 @@ Public Class Document
     End Sub
     ''' <summary>
     ''' Converts one row into entities. The per-row holders are cleared first, so each row adds at
-    ''' most one grantor, one grantee, one legal and one instrument. Values from earlier rows stay
-    ''' in Parties, Legals and DocumentEntity.
+    ''' most one grantor, one grantee, one legal, one instrument and one assessor number. Values
+    ''' from earlier rows stay in Parties, Legals and DocumentEntity.
     ''' </summary>
     Public Sub ParseFieldValues(lineParts As String(), lineNumber As Integer, isValidating As Boolean)
         _newGrantor = Nothing
         _newGrantee = Nothing
         _newDocInstrument = Nothing
         _newLegal = Nothing
+        _newAssessorNumberEntity = Nothing
         If ShouldCreate OrElse ShouldUpdate Then
             ' These lookups run only until a validation method has marked the first row processed.
             ' Instrument, customer and existence are therefore decided from the first row alone.
@@ -730,14 +731,15 @@ Public Class Document
         End If
     End Sub
     ''' <summary>
-    ''' Each call appends, with no duplicate check, to both the entity's list and AssessorNumbers.
+    ''' Each call appends a number that ParseFieldValues has not already added to both the entity's
+    ''' list and AssessorNumbers.
     ''' </summary>
     Private Sub _ValidateAssessorNumberField(lineParts As String())
 
         Dim assessorNumberField = UserSettings.MappedFieldSettings.MappedFields.Where(Function(mf) mf.MappedMelriBexField IsNot Nothing AndAlso mf.MappedMelriBexField?.Field = DataIntegrationWizardMelriBexFields.AssessorNumber).SingleOrDefault '<-- Assessor Number field
         If assessorNumberField IsNot Nothing Then
             Dim assessorNumber = lineParts(assessorNumberField.FieldIndex).Trim
-            If Not String.IsNullOrWhiteSpace(assessorNumber) Then
+            If Not String.IsNullOrWhiteSpace(assessorNumber) AndAlso Not AssessorNumbers.Contains(assessorNumber, StringComparer.OrdinalIgnoreCase) Then
                 If DocumentEntity.AssessorNumbers Is Nothing Then DocumentEntity.AssessorNumbers = New List(Of AssessorNumberEntity)
                 DocumentEntity.AssessorNumbers.Add(New AssessorNumberEntity() With {.AssessorNumber1 = assessorNumber})
                 AssessorNumbers.Add(assessorNumber)

@@ -137,6 +137,19 @@ Public Class DataOnlyJobTests
     End Sub
 
     <Fact>
+    Public Sub ProcessCreateNew_KeepsEachAssessorNumberOfADocumentOnce()
+        Dim wizardSettings = Mapping.DataSettings(store, store.WriteFile("assessor.csv", "Number,Recorded,Assessor", "D600,01/05/2024,A-1", "D600,01/05/2024,A-2"),
+            (DataIntegrationWizardMelriBexFields.DocNumber, "Documents", "DocumentNumber"),
+            (DataIntegrationWizardMelriBexFields.RecordDate, "Documents", "DateRecorded"),
+            (DataIntegrationWizardMelriBexFields.AssessorNumber, "AssessorNumbers", "AssessorNumber"))
+        wizardSettings.Step2Choice = DataIntegrationWizardStep2Choice.CreateNew
+        Dim results = Process(wizardSettings)
+
+        Assert.Equal({"A-1", "A-2"}, results.Documents.Single().AssessorNumbers)
+        Assert.Equal({"A-1", "A-2"}, New DocumentService(store.ConnectionString).GetDocument("D600", 1).AssessorNumbers.Select(Function(a) a.AssessorNumber1))
+    End Sub
+
+    <Fact>
     Public Sub ValidateCreateNew_ReportsLinesWithoutNumbersAndUnknownInstruments()
         Dim wizardSettings = Settings(store.WriteFile("faults.csv",
             "Number,Instrument,Recorded,Grantor,Grantee,Lot",
