@@ -35,7 +35,7 @@ Partial Public Class DataIntegrationProcessDataResults
 
             For Each DOC In DOCS
 
-                LEGALS.AddRange(DOC.Legals.Where(Function(l) l.Subdivision.IsSubdivisionMissingFromData))
+                LEGALS.AddRange(DOC.Legals.Where(Function(l) l.City.IsCityMissingFromDataFile))
             Next
 
             Return LEGALS

@@ -11,12 +11,6 @@ Imports DocuPro.Common.Enums
 Namespace POCO
 Partial Public Class DataIntegrationProcessDataResults
   Implements IDisposable
-  Public Property Documents As List(Of DataIntegrationWizardDocument)
-
-  Public Property LinesWithoutDocumentNumbers As List(Of StringIntegerContainer)
-  Public ReadOnly Property CitiesToCreate As List(Of CityEntity)
-  Public ReadOnly Property SubdivisionsToCreate As List(Of DataIntegrationWizardSubdivision)
-  Public ReadOnly Property InstrumentsToAdd As List(Of InstrumentEntity)
   ''' <summary>
   ''' Counts parties with a PT55 party, only in documents where both the document and its PT55
   ''' record should be created. For example, two such documents with 3 and 1 PT55 parties give 4.

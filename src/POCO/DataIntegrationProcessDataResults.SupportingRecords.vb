@@ -62,9 +62,8 @@ Namespace POCO
 
 		Public ReadOnly Property DocumentsInFile As Integer
 			Get
-				' Lines without document numbers are not in Documents, so they are added to give
-				' the file's full count.
-				Return Me.Documents.Count + LinesWithoutDocumentNumbers.Count
+				' Lines without a document number are already in Documents as placeholders.
+				Return Me.Documents.Count
 			End Get
 		End Property
 
